@@ -382,9 +382,9 @@ Partial Public Class CLE__STWO
             ' On the event path the function ends without a Return, so the caller gets False and
             ' strValore keeps whatever was assigned before the failure.
             If GestErrorCallThrow() Then
-                Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
             End If
         End Try
     End Function

@@ -320,9 +320,9 @@ Partial Public Class CLE__STWO
 
     Catch ex As Exception
       If GestErrorCallThrow() Then
-        Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
       Else
-        ThrowRemoteEvent(New SOLNONEXEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
+        ThrowRemoteEvent(New NTSEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
       End If
     End Try
 
@@ -343,9 +343,9 @@ Partial Public Class CLE__STWO
 
     Catch ex As Exception
       If GestErrorCallThrow() Then
-        Throw New SOLNONEXException(GestError(ex, Me, "", oApp.InfoError, "", False))
+        Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
       Else
-        ThrowRemoteEvent(New SOLNONEXEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
+        ThrowRemoteEvent(New NTSEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
       End If
     End Try
 

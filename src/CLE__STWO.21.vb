@@ -17,9 +17,9 @@ Partial Public Class CLE__STWO
             Return True
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
-                Throw New SOLNONEXException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
             End If
         End Try
     End Function
@@ -50,9 +50,9 @@ Partial Public Class CLE__STWO
             Return True
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
-                Throw New SOLNONEXException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
             End If
         End Try
     End Function
@@ -77,9 +77,9 @@ Partial Public Class CLE__STWO
             Return True
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
-                Throw New SOLNONEXException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
             End If
         End Try
     End Function
@@ -95,9 +95,9 @@ Partial Public Class CLE__STWO
             Return True
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
-                Throw New SOLNONEXException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
             End If
         End Try
     End Function
@@ -122,9 +122,9 @@ Partial Public Class CLE__STWO
             Return strPerc
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
-                Throw New SOLNONEXException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
             End If
             ' This is reached only when the error is raised as an event. Callers must treat "" as
             ' failure.
@@ -150,9 +150,9 @@ Partial Public Class CLE__STWO
             Return strPerc
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
-                Throw New SOLNONEXException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
             End If
             Return ""
         End Try
@@ -165,9 +165,9 @@ Partial Public Class CLE__STWO
             Return oCldStwo.GetEmailOperatFromUser(strDittaCorrente, strUser, strEmail)
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
-                Throw New SOLNONEXException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
+                Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))
             Else
-                ThrowRemoteEvent(New SOLNONEXEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
+                ThrowRemoteEvent(New NTSEventArgs("", CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False)))
             End If
         End Try
     End Function

@@ -1,34 +1,6 @@
 #If Not CLIENTBP Then
 Partial Public Class CLE__STWO
   Inherits CLE__WORD
-  '
-  '--- TYPE DEFINITIONS
-  '
-  Public oCldStwo As CLD__STWO
-  Public strDittaCorrente As String
-  Public strPrgParent As String
-
-  Public strPec As String
-  Public bUsaPec As Boolean
-  Public dtStswDataElab As Date
-  Public dttPubblica As DataTable
-  Public strElseTipocl As String
-
-  Public bStawGeneraOpportunStwo As Boolean
-  Public bStawGeneraCractStwo As Boolean
-  Public lModuliDittaDittStwo As Integer
-  Public lModuliExtDittaDittStwo As Integer
-  Public lModuliSupDittaDittStwo As Integer
-  Public bStawckRuolodestStwo As Boolean
-  Public bStawckDestconruoloStwo As Boolean
-  Public bStawScriviCractStwo As Boolean
-  Public strSendTipoStwo As String
-  Public strDtElabStwo As String
-  Public strTipoInviaA As String
-  Public strInviaA As String
-
-  Public oSend As CLE__SEND
-  Public CustomClass As Boolean
 
   '*******************************************************************
   Public Overridable Function TestPreElaboraBncrstam(strTipofile As String, _
