@@ -193,7 +193,7 @@ Partial Public Class CLE__STWO
                                         dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(TableCont)("td_codlead")
                                         dttDatiElabComplessivo.Rows(TableCont)("Riga") = TableCont
                                         If bDaReferente Then
-                                            dttDatiElabComplessivo.Rows(0)("Organig") = dttDatiDaElaborare.Rows(0)("td_organig")
+                                            dttDatiElabComplessivo.Rows(TableCont)("Organig") = dttDatiDaElaborare.Rows(TableCont)("td_organig")
                                         End If
                                     Next
                                 End If
@@ -255,7 +255,7 @@ Partial Public Class CLE__STWO
                                 drr(0)("xx_numero") = dttDatiDaElaborare.Rows(n)("tm_numdoc")
                             Case "BNCSGSCO"
                                 drr(0)("xx_tipork") = "§"
-                                drr(0)("xx_tipork") = dttDatiDaElaborare.Rows(n)("nnc_numcontr")
+                                drr(0)("xx_numero") = dttDatiDaElaborare.Rows(n)("nnc_numcontr")
                             ' For this program only the send-to columns are filled. No document
                             ' keys are copied.
                             Case "BNCVGESC"

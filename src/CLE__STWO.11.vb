@@ -283,7 +283,7 @@ Partial Public Class CLE__STWO
                     strValore = NTSCStr(dr("DesSpegen"))
                 Case "tm_speinc"
                     strValore = NTSCDec(dr("tm_speinc")).ToString(oApp.FormatImporti)
-                Case "tm_spegen.tabvpar_1.tb_desvpar"
+                Case "tm_cascom.tabvpar_1.tb_desvpar"
                     strValore = NTSCStr(dr("DesCascom"))
                 Case "xx_cascom"
                     ' This base comes from a member of the class, not from the row, so it shows

@@ -65,7 +65,7 @@ Partial Public Class CLE__STWO
                     ' size 1 = 6 and size 2 = 6 + 2 = 8.
                     If (dQuant Mod 6) <> 0 Then
                         If ((dQuant - ((Fix(dQuant / 6) * 6))) <= 6) And ((dQuant - ((Fix(dQuant / 6) * 6))) > 3) Then
-                            dMisura1 = ((Fix(dQuant / 6) * 6) / 2) + (dQuant - ((Fix(dQuant / 6) * 6) - 3))
+                            dMisura1 = ((Fix(dQuant / 6) * 6) / 2) + (dQuant - ((Fix(dQuant / 6) * 6)) - 3)
                         ElseIf ((dQuant - ((Fix(dQuant / 6) * 6))) > 6) Then
                             dMisura1 = ((Fix(dQuant / 6) * 6) / 2) + 3
                         Else

@@ -65,7 +65,7 @@ Partial Public Class CLE__STWO
             If nQuant Mod 6 <> 0 Then
 
               If nQuant - Fix(nQuant / 6) * 6 <= 6 And nQuant - Fix(nQuant / 6) * 6 > 3 Then
-                dMisura1 = dMisura1 + ((Fix(nQuant / 6) * 6) / 2) + (nQuant - ((Fix(nQuant / 6) * 6) - 3))
+                dMisura1 = dMisura1 + ((Fix(nQuant / 6) * 6) / 2) + (nQuant - ((Fix(nQuant / 6) * 6)) - 3)
               ElseIf nQuant - Fix(nQuant / 6) * 6 > 6 Then
                 dMisura1 = dMisura1 + ((Fix(nQuant / 6) * 6) / 2) + 3
               Else

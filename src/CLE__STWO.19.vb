@@ -108,15 +108,15 @@ Partial Public Class CLE__STWO
                     End If
                     dTotaleIntVal = dTotaleIntVal + dInteressiVal
                     If bIsInteressi Then
-                        dTotaleInsVal = NTSCDec(dsRow("sc_impvalda")) * -1 + dSpeinsoVal
                         ' The collection fees are converted with the row's currency, registration
                         ' date and exchange rate before being added to the currency total.
                         dSpeinsoVal = oCldComm.ConvImpEur(False, NTSCDec(dsRow("sc_speins")) * -1, NTSCInt(dsRow("sc_codvalu")), NTSCDate(dsRow("sc_datreg")), NTSCDec(dsRow("sc_cambio")), False)
+                        dTotaleInsVal = NTSCDec(dsRow("sc_impvalda")) * -1 + dSpeinsoVal
                         dTotaleVal = dTotaleVal + (NTSCDec(dsRow("sc_impvalda")) * -1 + dSpeinsoVal + dInteressiVal)
                         dTotaleRateVal = dTotaleRateVal + NTSCDec(dsRow("sc_impvalda")) * -1
                     Else
-                        dTotaleInsVal = NTSCDec(dsRow("sc_impvalda")) + dSpeinsoVal
                         dSpeinsoVal = oCldComm.ConvImpEur(False, NTSCDec(dsRow("sc_speins")), NTSCInt(dsRow("sc_codvalu")), NTSCDate(dsRow("sc_datreg")), NTSCDec(dsRow("sc_cambio")), False)
+                        dTotaleInsVal = NTSCDec(dsRow("sc_impvalda")) + dSpeinsoVal
                         dTotaleVal = dTotaleVal + (NTSCDec(dsRow("sc_impvalda")) + dSpeinsoVal + dInteressiVal)
                         dTotaleRateVal = dTotaleRateVal + NTSCDec(dsRow("sc_impvalda"))
                     End If

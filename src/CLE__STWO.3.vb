@@ -351,7 +351,7 @@ Partial Public Class CLE__STWO
                 Case "xx_totalerate"
                     strValore = Format(dTotaleRate, oApp.FormatImporti)
                 Case "xx_totaleratev"
-                    strValore = Format(dTotaleRateVal, oApp.FormatImporti)
+                    strValore = Format(dTotaleRateVal, oApp.FormatImpVal)
                 Case "xx_intspese"
                     ' Interest plus the row's collection costs. NTSCDec is used so the sum is
                     ' computed on a decimal before formatting.

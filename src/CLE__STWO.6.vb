@@ -154,7 +154,7 @@ Partial Public Class CLE__STWO
                     Case 2
                         Return "ar_forn"
                     Case 3
-                        Return "ar_marc"
+                        Return "ar_codmarc"
                     Case 4
                         Return "ar_famprod"
                     Case Else

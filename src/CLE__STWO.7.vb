@@ -298,6 +298,7 @@ Partial Public Class CLE__STWO
       bStawScriviCractStwo = bStawScriviCract
       strSendTipoStwo = strSendTipo
       strDtElabStwo = strDtElab
+      Me.strElseTipocl = strElseTipocl
 
       If Not TestPreElaboraBn__lsel(strTipofile, strModello, strFileOut, bModifWordAfter, strDtElab) Then
         Return False

@@ -56,6 +56,7 @@ Partial Public Class CLE__STWO
             bStawScriviCractStwo = bStawScriviCract
             strSendTipoStwo = strSendTipo
             strDtElabStwo = strDtElab
+            Me.strElseTipocl = strElseTipocl
 
             '*** Esegue Test Pre-Elaborazione
             If Me.TestPreElaboraBncrstam(strTipofile, strModello, strFileOut, bModifWordAfter, strDtElab) = False Then

@@ -439,7 +439,7 @@ Partial Public Class CLE__STWO
                     Return "BSCRSTAM"
                 Case "G"
                     Return "BSCRGSOF"
-                Case "V"
+                Case "@"
                     Return "BNCVGESC"
                 Case "W"
                     Return "BNCSGSCO"
