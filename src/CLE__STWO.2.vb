@@ -100,6 +100,7 @@ Partial Public Class CLE__STWO
 			' Totals are reset on every run so they do not carry over from a previous call on the
 			' same instance.
 			lProg = -1
+			nDocOld = -1
 			dInteressi = 0
 			dTotale = 0
 			dTotaleInt = 0
@@ -138,6 +139,7 @@ Partial Public Class CLE__STWO
 			End If
 
 			If strTipofile = "U" Then 'Word
+				strNomeFileParams = Nothing
 				' .OTT templates, and .DOTX templates when DOTX_No_Word is non-zero, go through
 				' OpenOffice. The template name needs at least 5 characters, since both Substring
 				' calls run (Or does not short-circuit).
