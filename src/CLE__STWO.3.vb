@@ -20,8 +20,7 @@ Partial Public Class CLE__STWO
         Dim strIban As String = ""
         ' Every failure in this block, including a missing column or a DBNull assigned straight to
         ' a String, lands in the Catch. There the field is reported as unknown in the text and
-        ' False is returned. The name shown drops the first and last character of strCampo, so
-        ' "<sc_conto>" appears as "sc_conto".
+        ' False is returned.
         Try
             strCin = ""
             strAbi = ""
@@ -372,7 +371,7 @@ Partial Public Class CLE__STWO
 
         Catch excErr As Exception
             'campo sconosciuto
-            strValore = "[campo '" & Mid(strCampo, 2, Len(strCampo) - 2) & "' sconosciuto]"
+            strValore = "[campo '" & strCampo & "' sconosciuto]"
             Return False
         End Try
 

@@ -397,12 +397,9 @@ Partial Public Class CLE__STWO
             Return True
         Catch ex As Exception
             ' Reached when the row lacks the column a case reads, or when a conversion or format
-            ' call throws. Mid drops the first and last character of strCampo, so "[ar_xyz]"
-            ' yields the text "[campo 'ar_xyz' sconosciuto]". The function then ends without a
-            ' Return and gives False, yet strValore already holds this text. A strCampo shorter
-            ' than two characters makes the Mid length negative, and Mid then throws from inside
-            ' this handler.
-            strValore = "[campo '" & Mid(strCampo, 2, Len(strCampo) - 2) & "' sconosciuto]"
+            ' call throws. The function then ends without a Return and gives False, yet strValore
+            ' already holds this text.
+            strValore = "[campo '" & strCampo & "' sconosciuto]"
         End Try
     End Function
 End Class
