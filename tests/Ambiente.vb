@@ -1,5 +1,7 @@
 ' Ambiente di prova: una cartella propria, il database della ditta fatto dallo schema di src/ e un
 ' CLE__STWO preparato come lo prepara il programma chiamante (CLE__APP, Init, PrgParent, LeggiDatiDitta).
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class Ambiente
     Implements IDisposable
 
