@@ -196,38 +196,14 @@ Public Class CLD__STWO
     '--- BNCRGSOF: le righe delle offerte della query del chiamante
     '-------------------------------------------------------------
     Public Overridable Function GetDataBncrgsof(ByVal strDitta As String, ByVal strQuery As String, ByRef strSelectEx As String, ByRef dttRis As DataTable) As Boolean
-        Dim strSQL As String
-        Try
-            strSQL = "SELECT * FROM (" & strQuery & ") AS q"
-
-            strSelectEx = strSQL
-            dttRis = ApriTabella(strSQL)
-            Return True
-
-        Catch ex As Exception
-            If CLN__STD.GestErrorCallThrow() Then Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
-            CLN__STD.GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
-            Return False
-        End Try
+        Return GetDataBnorconf(strDitta, strQuery, strSelectEx, dttRis)
     End Function
 
     '-------------------------------------------------------------
     '--- BNPABOLL: le righe delle parcelle della query del chiamante
     '-------------------------------------------------------------
     Public Overridable Function GetDataBnpaboll(ByVal strDitta As String, ByVal strQuery As String, ByRef strSelectEx As String, ByRef dttRis As DataTable) As Boolean
-        Dim strSQL As String
-        Try
-            strSQL = "SELECT * FROM (" & strQuery & ") AS q"
-
-            strSelectEx = strSQL
-            dttRis = ApriTabella(strSQL)
-            Return True
-
-        Catch ex As Exception
-            If CLN__STD.GestErrorCallThrow() Then Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))
-            CLN__STD.GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
-            Return False
-        End Try
+        Return GetDataBnorconf(strDitta, strQuery, strSelectEx, dttRis)
     End Function
 
     '-------------------------------------------------------------

@@ -354,8 +354,6 @@ Partial Public Class CLE__STWO
     '-------------------------------------------------------------
     Public Overridable Function SostituisciCampoIMGBnmglsar(ByRef dtr As DataRow, ByRef MyRange As Microsoft.Office.Interop.Word.Range, ByVal strBook1 As String, ByVal strBook2 As String) As Boolean
         Dim strFile As String = ""
-        Dim oShape As Microsoft.Office.Interop.Word.InlineShape
-        Dim dRapporto As Decimal
         Try
             Select Case strBook1
                 Case "ar_gif1", "ar_gif2"
@@ -364,12 +362,7 @@ Partial Public Class CLE__STWO
                     Return MyBase.SostituisciCampoIMG(dtr, MyRange, strBook1, strBook2)
             End Select
 
-            If strFile <> "" AndAlso System.IO.File.Exists(strFile) Then
-                oShape = MyRange.InlineShapes.AddPicture(strFile)
-                dRapporto = CDec(oShape.Width) / CDec(oShape.Height)
-                oShape.Height = nAltezzaGif
-                oShape.Width = CSng(nAltezzaGif * dRapporto)
-            End If
+            AggiungiImmagine(MyRange, strFile)
 
             Return True
         Catch ex As Exception
@@ -388,8 +381,6 @@ Partial Public Class CLE__STWO
     '-------------------------------------------------------------
     Public Overridable Function SostituisciCampoIMGBnorconf(ByRef dtr As DataRow, ByRef MyRange As Microsoft.Office.Interop.Word.Range, ByVal strBook1 As String, ByVal strBook2 As String) As Boolean
         Dim strFile As String = ""
-        Dim oShape As Microsoft.Office.Interop.Word.InlineShape
-        Dim dRapporto As Decimal
         Try
             Select Case strBook1
                 Case "ar_gif1", "mo_codart.ar_gif1", "det_codart.ar_gif1", "nnr_codart.ar_gif1"
@@ -400,12 +391,7 @@ Partial Public Class CLE__STWO
                     Return MyBase.SostituisciCampoIMG(dtr, MyRange, strBook1, strBook2)
             End Select
 
-            If strFile <> "" AndAlso System.IO.File.Exists(strFile) Then
-                oShape = MyRange.InlineShapes.AddPicture(strFile)
-                dRapporto = CDec(oShape.Width) / CDec(oShape.Height)
-                oShape.Height = nAltezzaGif
-                oShape.Width = CSng(nAltezzaGif * dRapporto)
-            End If
+            AggiungiImmagine(MyRange, strFile)
 
             Return True
         Catch ex As Exception
@@ -416,6 +402,21 @@ Partial Public Class CLE__STWO
             End If
         End Try
     End Function
+
+    '-------------------------------------------------------------
+    '--- Immagine dell'articolo aggiunta al punto del documento, alta nAltezzaGif e larga in
+    '--- proporzione; nessuna immagine se il percorso e' vuoto o il file non esiste
+    '-------------------------------------------------------------
+    Private Sub AggiungiImmagine(ByRef MyRange As Microsoft.Office.Interop.Word.Range, ByVal strFile As String)
+        Dim oShape As Microsoft.Office.Interop.Word.InlineShape
+        Dim dRapporto As Decimal
+        If strFile <> "" AndAlso System.IO.File.Exists(strFile) Then
+            oShape = MyRange.InlineShapes.AddPicture(strFile)
+            dRapporto = CDec(oShape.Width) / CDec(oShape.Height)
+            oShape.Height = nAltezzaGif
+            oShape.Width = CSng(nAltezzaGif * dRapporto)
+        End If
+    End Sub
 
     '-------------------------------------------------------------
     '--- BNCRGSOF (G): file indicato nella riga (campi "D" di
