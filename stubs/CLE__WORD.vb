@@ -446,17 +446,7 @@ Public Class CLE__WORD
 
     ' Scrive in strFilePdf un PDF di una pagina con il testo del documento OpenOffice strFileOdt
     Public Overridable Function OdtToPdf(ByVal strFileOdt As String, ByVal strFilePdf As String) As Boolean
-        Try
-            ScriviPdf(strFileOdt, strFilePdf)
-            Return True
-        Catch ex As Exception
-            If GestErrorCallThrow() Then
-                Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
-            Else
-                ThrowRemoteEvent(New NTSEventArgs("", GestError(ex, Me, "", oApp.InfoError, "", False)))
-            End If
-            Return False
-        End Try
+        Return DocToPdf(strFileOdt, strFilePdf)
     End Function
 
     ' Il renderer: una pagina A4, Helvetica, il corpo ridotto quanto serve perché il testo ci stia
