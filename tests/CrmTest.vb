@@ -23,7 +23,7 @@ Public Class CrmTest
                           ByVal bOpp As Boolean, ByVal bCract As Boolean, ByVal bScrivi As Boolean, Optional ByVal strSendTipo As String = " ",
                           Optional ByVal bRuolo As Boolean = False) As Boolean
         Return amb.oStwo.GeneraFileBn__lsel(strTipo, strModello, strOut, False, "2026-12-15", False, strSendTipo, "", False, False, strErr, bOpp, bCract, strTipocl,
-                                            bRuolo, False, "Fiera 2027", "ART1", "7", 1, 2, 3, "Richiamare", 4, "2027-01-10", 9.5D, "8", 0, 0, bScrivi, "COMM", False, 0, False)
+                                            bRuolo, False, "Fiera 2027", "ART1", "7", 1, 2, 3, "Richiamare", 4, "2027-01-10", 9.5D, "8", 0, 0, bScrivi, "COMM", False, 0)
     End Function
 
     ' Le righe della SELECT: campi separati da " ", righe da "|"
@@ -169,7 +169,7 @@ Public Class CrmTest
     Public Sub TestPreElaboraBncrstamControlliInOrdine()
         Using amb = Prepara("BNCRSTAM")
             VerificaControlli(amb, Function(t, m, o) amb.oStwo.GeneraFileBncrstam(t, m, o, False, "2026-12-15", False, " ", "", False, False, strErr, True, True, "L", False, False,
-                                                                                  "", "", "", 0, 0, 0, "", 0, "", 0D, "", 0, 0, True, "", False, 0, False), CasiComuni(amb, ""))
+                                                                                  "", "", "", 0, 0, 0, "", 0, "", 0D, "", 0, 0, True, "", False, 0), CasiComuni(amb, ""))
             Assert.Equal(0, amb.Tabella("SELECT * FROM tabnuma").Rows.Count)
         End Using
     End Sub

@@ -33,6 +33,8 @@ Public Class SollecitiTest
                             Optional ByVal bIncr As Boolean = False, Optional ByVal bApplica As Boolean = False, Optional ByVal bProtCost As Boolean = False,
                             Optional ByVal strProtCost As String = "", Optional ByVal nProtProg As Integer = 0, Optional ByVal strProt As String = "",
                             Optional ByVal bSend As Boolean = False, Optional ByVal bPdf As Boolean = False) As Boolean
+        If Not bPdf Then Return amb.oStwo.GeneraFileBncgstsc(strTipo, strModello, strOut, nTipoModello, False, "2026-12-15", bCalcInt, "2026-12-30", bSolo, nSolo, bIncr,
+                                                             bApplica, dPerc, bProtCost, strProtCost, nProtProg, strProt, bSend, "S", "Sollecito", False, False, strSendErrors, False)
         Return amb.oStwo.GeneraFileBncgstsc(strTipo, strModello, strOut, nTipoModello, False, "2026-12-15", bCalcInt, "2026-12-30", bSolo, nSolo, bIncr, bApplica, dPerc,
                                             bProtCost, strProtCost, nProtProg, strProt, bSend, "S", "Sollecito", False, False, strSendErrors, False, bPdf)
     End Function
