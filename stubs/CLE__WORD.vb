@@ -90,6 +90,8 @@ Public Class CLE__WORD
 
         dttWord = dttTable
         strCampiKey = strCampiChiave
+        ' Un file unico in una cartella: il nome del modello con l'estensione del documento
+        If bUnicoFile AndAlso Right(strFileOut, 1) = "\" Then strFileOut &= NomeSenzaEstensione(strModello) & RitornaExt(strModello)
         For Each strChiave In strCampiChiave.Split("|"c)
             If strChiave.Trim <> "" Then lstChiavi.Add(strChiave.Trim)
         Next

@@ -60,6 +60,11 @@ Public Class ProgettiTest
                                                    "{RIGHE}" & vbLf & "{co_comme} {co_descr1} {an_descr1}" & vbLf & "{/RIGHE}"), strOut, 1))
             Assert.Equal(amb.strDir & "commesse.doc", strOut)
             Assert.Equal("Prot. 2026/A/1 doc OFF" & vbLf & "7 Capannone Rossi spa" & vbLf, File.ReadAllText(strOut))
+
+            ' "M": il file unico nella cartella, con il nome del modello
+            Dim strCartella As String = amb.strDir & "out\"
+            Assert.True(Prog(amb, "M", amb.strDir & "commesse.dot", strCartella, 2))
+            Assert.Equal("Prot. 2026/A/2 doc OFF" & vbLf & "7 Capannone Rossi spa" & vbLf, File.ReadAllText(strCartella & "commesse.doc"))
         End Using
     End Sub
 
