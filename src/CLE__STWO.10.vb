@@ -122,7 +122,7 @@ Partial Public Class CLE__STWO
                     If Not dttDatiElabComplessivo Is Nothing And Not dttDatiDaElaborare Is Nothing Then
                         If dttDatiDaElaborare.Rows.Count > 0 Then
                             For TableCont = 0 To (dttDatiElabComplessivo.Rows.Count - 1)
-                                dttDatiElabComplessivo.Rows(0)("Conto") = dttDatiDaElaborare.Rows(0)("td_conto")
+                                dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("td_conto")
                             Next
                         End If
                     End If
@@ -133,11 +133,9 @@ Partial Public Class CLE__STWO
                             bOrgOk = True
                             If dttDatiDaElaborare.Rows.Count > 0 Then
                                 For TableCont = 0 To (dttDatiElabComplessivo.Rows.Count - 1)
-                                    dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(TableCont)("td_codlead")
-                                    ' Riga stores the source row index. The loop after the
-                                    ' printing step uses it to find the output row for each source
-                                    ' record.
-                                    dttDatiElabComplessivo.Rows(TableCont)("Riga") = TableCont
+                                    ' Riga is the index of the document's first source row. The loop after the
+                                    ' printing step uses it to find the output row for each source record.
+                                    dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("td_codlead")
                                 Next
                             End If
                         End If
@@ -146,8 +144,7 @@ Partial Public Class CLE__STWO
                             If Not dttDatiElabComplessivo Is Nothing And Not dttDatiDaElaborare Is Nothing Then
                                 If dttDatiDaElaborare.Rows.Count > 0 Then
                                     For TableCont = 0 To (dttDatiElabComplessivo.Rows.Count - 1)
-                                        dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(TableCont)("tm_conto")
-                                        dttDatiElabComplessivo.Rows(TableCont)("Riga") = TableCont
+                                        dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("tm_conto")
                                     Next
                                 End If
                             End If
@@ -177,9 +174,9 @@ Partial Public Class CLE__STWO
                         If Not dttDatiElabComplessivo Is Nothing And Not dttDatiDaElaborare Is Nothing Then
                             If dttDatiDaElaborare.Rows.Count > 0 Then
                                 For TableCont = 0 To (dttDatiElabComplessivo.Rows.Count - 1)
-                                    dttDatiElabComplessivo.Rows(0)("Conto") = dttDatiDaElaborare.Rows(0)("td_conto")
+                                    dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("td_conto")
                                     If bDaReferente Then
-                                        dttDatiElabComplessivo.Rows(0)("Organig") = dttDatiDaElaborare.Rows(0)("td_organig")
+                                        dttDatiElabComplessivo.Rows(TableCont)("Organig") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("td_organig")
                                     End If
                                 Next
                             End If
@@ -190,10 +187,9 @@ Partial Public Class CLE__STWO
                                 bOrgOk = True
                                 If dttDatiDaElaborare.Rows.Count > 0 Then
                                     For TableCont = 0 To (dttDatiElabComplessivo.Rows.Count - 1)
-                                        dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(TableCont)("td_codlead")
-                                        dttDatiElabComplessivo.Rows(TableCont)("Riga") = TableCont
+                                        dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("td_codlead")
                                         If bDaReferente Then
-                                            dttDatiElabComplessivo.Rows(TableCont)("Organig") = dttDatiDaElaborare.Rows(TableCont)("td_organig")
+                                            dttDatiElabComplessivo.Rows(TableCont)("Organig") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("td_organig")
                                         End If
                                     Next
                                 End If
@@ -203,8 +199,7 @@ Partial Public Class CLE__STWO
                                 If Not dttDatiElabComplessivo Is Nothing And Not dttDatiDaElaborare Is Nothing Then
                                     If dttDatiDaElaborare.Rows.Count > 0 Then
                                         For TableCont = 0 To (dttDatiElabComplessivo.Rows.Count - 1)
-                                            dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(TableCont)("tm_conto")
-                                            dttDatiElabComplessivo.Rows(TableCont)("Riga") = TableCont
+                                            dttDatiElabComplessivo.Rows(TableCont)("Conto") = dttDatiDaElaborare.Rows(CLN__STD.NTSCInt(dttDatiElabComplessivo.Rows(TableCont)("Riga")))("tm_conto")
                                         Next
                                     End If
                                 End If

@@ -142,17 +142,29 @@ Public Class OrdiniTest
 
     <Fact>
     Public Sub Bnpaboll()
-        ' Parcelle: tipo documento a parole, netto a pagare, un documento per parcella, l'allegato BSPABOLL
+        ' Parcelle: tipo documento a parole, netto a pagare, un documento per parcella, l'allegato BSPABOLL;
+        ' inviate in PDF, ognuna con le chiavi e al destinatario suoi
         Using amb = Prepara("BNPABOLL", "SELECT testpar.*, mm_riga, mm_descr, mm_quant, mm_prezzo, mm_valore, an_descr1 FROM testpar" &
-                                        " JOIN movpar ON mm_numdoc = tm_numdoc JOIN anagra ON an_conto = tm_conto ORDER BY mm_riga")
-            amb.Sql("INSERT INTO testpar (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_conto, tm_totdoc, tm_ritenut, tm_altriprev) VALUES ('PROVA', '1', 2026, 'P', 15, 1001, 1000, 200, 40)")
-            amb.Sql("INSERT INTO movpar (codditt, mm_numdoc, mm_riga, mm_descr, mm_quant, mm_prezzo, mm_valore) VALUES ('PROVA', 15, 1, 'Consulenza', 2, 400, 800), ('PROVA', 15, 2, 'Spese', 1, 200, 200)")
-            Dim strDoc() As String = Genera(amb, "parcella.dot", "{xx_tipork} {tm_numdoc}/{tm_serie} - {tm_conto.an_descr1}" & vbLf & "{RIGHE}" & vbLf &
-                                            "{mm_descr} {mm_quant} x {mm_prezzo} = {mm_valore}" & vbLf & "{/RIGHE}" & vbLf & "Netto a pagare {xx_totdoc}" & vbLf)
-            Assert.Equal({"Fattura 15/P - Rossi spa" & vbLf & "Consulenza 2.0 x 400.00 = 800.00" & vbLf & "Spese 1.0 x 200.00 = 200.00" & vbLf & "Netto a pagare 760.00" & vbLf}, strDoc)
-            Dim strFile As String = amb.strDir & "out\parcella_PROVA10011" & "2026P15.doc"
-            Assert.Equal({"BSPABOLL|M|1|2026|P|15|1001|S|" & strFile}, Allegati(amb))
-            Assert.Equal({"1001|" & strFile & "|0|0|1|P|2026|15||E|ufficio@prova.it"}, Righe(amb.oStwo.dttPubblica))
+                                        " JOIN movpar ON mm_numdoc = tm_numdoc JOIN anagra ON an_conto = tm_conto ORDER BY tm_numdoc, mm_riga")
+            amb.Sql("INSERT INTO testpar (codditt, tm_tipork, tm_anno, tm_serie, tm_numdoc, tm_conto, tm_totdoc, tm_ritenut, tm_altriprev) VALUES" &
+                    " ('PROVA', '1', 2026, 'P', 15, 1001, 1000, 200, 40), ('PROVA', '1', 2026, 'P', 16, 1002, 300, 0, 0)")
+            amb.Sql("INSERT INTO movpar (codditt, mm_numdoc, mm_riga, mm_descr, mm_quant, mm_prezzo, mm_valore) VALUES ('PROVA', 15, 1, 'Consulenza', 2, 400, 800), ('PROVA', 15, 2, 'Spese', 1, 200, 200)," &
+                    " ('PROVA', 16, 1, 'Perizia', 1, 100, 100), ('PROVA', 16, 2, 'Sopralluogo', 1, 100, 100), ('PROVA', 16, 3, 'Spese', 1, 100, 100)")
+            amb.Sql("UPDATE anagra SET an_email = 'conto' || an_conto || '@prova.it'")
+            amb.oStwo.strInviaA = ""
+            Dim strOut As String = amb.strDir & "out\", strErr As String = ""
+            Assert.True(amb.oStwo.GeneraFileBnorconf("M", amb.Modello("parcella.dot", "{xx_tipork} {tm_numdoc}/{tm_serie} - {tm_conto.an_descr1}" & vbLf & "{RIGHE}" & vbLf &
+                                                     "{mm_descr} {mm_quant} x {mm_prezzo} = {mm_valore}" & vbLf & "{/RIGHE}" & vbLf & "Netto a pagare {xx_totdoc}" & vbLf),
+                                                     strOut, False, "2026-12-15", True, "S", "Parcella", False, False, strErr, False, True), amb.Messaggi())
+            Dim strFile As String = amb.strDir & "out\parcella_PROVA10011" & "2026P15", strFile2 As String = amb.strDir & "out\parcella_PROVA10021" & "2026P16"
+            Assert.Equal("Fattura 15/P - Rossi spa" & vbLf & "Consulenza 2.0 x 400.00 = 800.00" & vbLf & "Spese 1.0 x 200.00 = 200.00" & vbLf & "Netto a pagare 760.00" & vbLf, File.ReadAllText(strFile & ".doc"))
+            Assert.Equal({"BSPABOLL|M|1|2026|P|15|1001|S|" & strFile & ".doc", "BSPABOLL|M|1|2026|P|16|1002|S|" & strFile2 & ".doc"}, Allegati(amb))
+            Assert.Equal({"1001|" & strFile & ".PDF|0|0|1|P|2026|15||E|", "1002|" & strFile2 & ".PDF|2|0|1|P|2026|16||E|"}, Righe(amb.oStwo.dttPubblica))
+            Assert.Equal("", strErr)
+            For Each strMail As String In CrmTest.Posta(amb)
+                Assert.Contains(If(strMail.Contains("conto1001@prova.it"), "2026P15.PDF", "2026P16.PDF"), strMail)
+            Next
+            Assert.Equal(2, CrmTest.Posta(amb).Length)
         End Using
     End Sub
 
