@@ -449,14 +449,18 @@ Public Class CLD__STWO
     End Function
 
     '-------------------------------------------------------------
-    '--- Come il conto riceve i documenti (an_usaem: "S" e-mail); "" se il conto non esiste
+    '--- Come il conto, o con bLead il lead, riceve i documenti (an_usaem / le_usaem: "S" e-mail); "" se non esiste
     '-------------------------------------------------------------
-    Public Overridable Function GetTipoSend(ByVal strDitta As String, ByVal lConto As Integer) As String
+    Public Overridable Function GetTipoSend(ByVal strDitta As String, ByVal lConto As Integer, Optional ByVal bLead As Boolean = False) As String
         Dim dttConto As DataTable
         Try
-            dttConto = ApriTabella("SELECT an_usaem FROM anagra WHERE codditt = @p0 AND an_conto = @p1", strDitta, lConto)
+            If bLead Then
+                dttConto = ApriTabella("SELECT le_usaem FROM leads WHERE codditt = @p0 AND le_codlead = @p1", strDitta, lConto)
+            Else
+                dttConto = ApriTabella("SELECT an_usaem FROM anagra WHERE codditt = @p0 AND an_conto = @p1", strDitta, lConto)
+            End If
             If dttConto.Rows.Count = 0 Then Return ""
-            Return CLN__STD.NTSCStr(dttConto.Rows(0)("an_usaem"))
+            Return CLN__STD.NTSCStr(dttConto.Rows(0)(0))
 
         Catch ex As Exception
             If CLN__STD.GestErrorCallThrow() Then Throw New NTSException(CLN__STD.GestError(ex, Me, "", oApp.InfoError, "", False))

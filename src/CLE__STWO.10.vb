@@ -288,10 +288,10 @@ Partial Public Class CLE__STWO
 
                 If (strSendTipo = " " Or strSendTipo = "S") And bConvPdf Then 'dato che l'invio PEC e semi-automatico, se il file non sarà necessariamente un .PDF, lo rende tale prima della chiamata
                     For Each dr As DataRow In dttDatiElabComplessivo.Rows
-                        ' With " " the send type is decided per account. Only accounts whose type
-                        ' is "S" get a PDF, and the others keep their original file.
+                        ' With " " the send type is decided per recipient (a lead for BNCRGSOF). Only
+                        ' recipients whose type is "S" get a PDF, and the others keep their original file.
                         If strSendTipo = " " Then
-                            If oCldStwo.GetTipoSend(strDittaCorrente, CLN__STD.NTSCInt(dr.Item("conto"))) = "S" Then
+                            If oCldStwo.GetTipoSend(strDittaCorrente, CLN__STD.NTSCInt(dr.Item("conto")), bOrgOk) = "S" Then
                             Else
                                 Continue For
                             End If

@@ -441,7 +441,7 @@ Partial Public Class CLE__STWO
         If (strSendTipo = " " Or strSendTipo = "S") And bConvPdf Then
           For Each drCnv As DataRow In dtbDx.Rows
             If strSendTipo = " " Then
-              If oCldStwo.GetTipoSend(strDittaCorrente, CLN__STD.NTSCInt(drCnv("conto"))) <> "S" Then
+              If oCldStwo.GetTipoSend(strDittaCorrente, CLN__STD.NTSCInt(drCnv("conto")), bSegType) <> "S" Then
                 Continue For
               End If
             End If

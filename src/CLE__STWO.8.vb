@@ -172,12 +172,12 @@ Partial Public Class CLE__STWO
                 oSend.Init(oApp, Nothing, Nothing, "", False, "", "")
 
                 ' Conversion happens only for these send types with bConvPdf set. With type " ",
-                ' each account's own send type decides, and only accounts of type "S" are
+                ' each lead's own send type decides, and only leads of type "S" are
                 ' converted.
                 If (strSendTipo = " " Or strSendTipo = "S") And bConvPdf Then 'Se invio multiplo controlla l'estenzione per sapere se il file è stato convertito in pdf
                     For Each oDtrConto As Data.DataRow In dttFileGenerati.Rows
                         If strSendTipo = " " Then
-                            If oCldStwo.GetTipoSend(strDittaCorrente, NTSCInt(oDtrConto("conto"))) <> "S" Then
+                            If oCldStwo.GetTipoSend(strDittaCorrente, NTSCInt(oDtrConto("conto")), True) <> "S" Then
                                 Continue For
                             End If
                         End If

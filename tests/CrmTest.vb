@@ -128,23 +128,24 @@ Public Class CrmTest
     Public Sub BncrstamStampaCrmInviataInPdfDallaPec()
         Using amb = Prepara("BNCRSTAM")
             amb.Sql("INSERT INTO opportun (codditt, op_codoppo, op_codlead, op_oggetto) VALUES ('PROVA', 50, 11, 'Fiera 2026')")
+            amb.Sql("INSERT INTO anagra (codditt, an_conto, an_descr1, an_usaem) VALUES ('PROVA', 11, 'Conto 11', 'N')")   ' non il lead 11
             amb.oStwo.strQuery = "SELECT le_codlead, le_descr1, le_contatt, le_usaem FROM leads WHERE codditt = 'PROVA'"
             amb.oStwo.strOp_Oggetto = "Fiera 2026"              ' nTipoQuery 0: solo i lead con un'opportunita' di quell'oggetto
             amb.oStwo.bUsaPec = True
             amb.oStwo.strPec = "pec@prova.it"
             Dim strOut As String = "stampe"
-            Assert.True(amb.oStwo.GeneraFileBncrstam("U", amb.Modello("stampa.dot", "Gentile {le_contatt}"), strOut, False, "2026-12-15", True, "S", "Invito", False, False, strErr,
+            Assert.True(amb.oStwo.GeneraFileBncrstam("U", amb.Modello("stampa.dot", "Gentile {le_contatt}"), strOut, False, "2026-12-15", True, " ", "Invito", False, False, strErr,
                                                      True, True, "L", False, False, "Fiera 2027", "ART1", "7", 1, 2, 3, "Richiamare", 4, "2027-01-10", 9.5D, "8", 0, 0, True, "", False, 0, True))
 
             ' Il nome relativo va nella cartella di Office; il documento del solo lead 11, allegato del lead e del suo conto
             Assert.Equal(amb.oApp.OfficeDir & "\stampe.doc", strOut)
             Assert.Equal("Gentile Mario Rossi" & vbLf, File.ReadAllText(strOut))
             Assert.Equal("BSCRSTAM R 1001 11 " & strOut, Righe(amb, "SELECT al_nomprog, al_tipocod, al_conto, al_codlead, al_file FROM allole"))
-            ' "M": lead e persona dalla riga; l'invio "S" fa l'attivita' eseguita di tipo e-mail
+            ' "M": lead e persona dalla riga; l'invio col tipo del lead (e-mail) fa l'attivita' eseguita di tipo e-mail
             Assert.Equal("1 11 Fiera 2027|50 11 Fiera 2026", Righe(amb, "SELECT op_codoppo, op_codlead, op_oggetto FROM opportun ORDER BY op_codoppo"))
             Assert.Equal("1 11 1 4 Mario Rossi D|2 11 1 5  E", Righe(amb, "SELECT ca_codcract, ca_codlead, ca_codoppo, ca_codtaco, ca_persona, ca_status FROM cract ORDER BY ca_codcract"))
 
-            ' Convertito in PDF e inviato all'e-mail del lead dalla PEC; poi l'utente torna quello di prima
+            ' Convertito in PDF (il lead riceve per e-mail) e inviato all'e-mail del lead dalla PEC; poi l'utente torna quello di prima
             Assert.Equal("", strErr)
             Assert.True(File.Exists(amb.oApp.OfficeDir & "\stampe.PDF"))
             Dim strMail As String = Posta(amb).Single
