@@ -140,7 +140,7 @@ Public Class CLD__STWO
     '--- bDestconruolo), campi delle anagrafiche aggiuntive di conto e lead, colonne di lavoro del CRM
     '--- scritte da StampaWordAfterReadRow e lette da GeneraOpportunCract e ScriviCract
     '-------------------------------------------------------------
-    Protected Overridable Function SelectDestinatari(ByVal strQuery As String, ByVal bLead As Boolean, ByVal bRuolodest As Boolean, ByVal bDestconruolo As Boolean, _
+    Public Overridable Function SelectDestinatari(ByVal strQuery As String, ByVal bLead As Boolean, ByVal bRuolodest As Boolean, ByVal bDestconruolo As Boolean, _
                                                      ByVal bGestAnaExtAnagra As Boolean, ByVal bGestAnaExtLeads As Boolean, ByVal strCodruolo As String, _
                                                      ByVal dicParam As Dictionary(Of String, Object)) As String
         Dim strCampi As String = "q.*"
@@ -276,7 +276,7 @@ Public Class CLD__STWO
     '--- Condizione sugli stati con il flag impostato (il flag n e' lo stato n), es. "q.co_stato IN (0, 2)";
     '--- nessun flag: nessuna riga
     '-------------------------------------------------------------
-    Protected Overridable Function CondizioneStati(ByVal strCampo As String, ByVal bStati() As Boolean) As String
+    Public Overridable Function CondizioneStati(ByVal strCampo As String, ByVal bStati() As Boolean) As String
         Dim strStati As String = ""
         For i As Integer = 0 To bStati.Length - 1
             If bStati(i) Then strStati &= IIf(strStati <> "", ", ", "").ToString & i.ToString
@@ -591,7 +591,6 @@ Public Class CLD__STWO
             dttLead = ApriTabella("SELECT MIN(leads.le_codlead) AS le_codlead FROM leads" & _
                                   " INNER JOIN anagra ON anagra.codditt = leads.codditt AND anagra.an_conto = leads.le_conto" & _
                                   " WHERE leads.codditt = @p0 AND leads.le_conto = @p1 AND anagra.an_tipo = @p2", strDitta, lConto, strTipo)
-            If dttLead.Rows.Count = 0 Then Return 0
             Return CLN__STD.NTSCInt(dttLead.Rows(0)("le_codlead"))
 
         Catch ex As Exception
@@ -668,7 +667,7 @@ Public Class CLD__STWO
     '-------------------------------------------------------------
     '--- I parametri @nome della query che sono colonne della riga, con il valore della riga
     '-------------------------------------------------------------
-    Protected Overridable Function ParametriDaRiga(ByVal strSQL As String, ByVal dtr As DataRow) As Dictionary(Of String, Object)
+    Public Overridable Function ParametriDaRiga(ByVal strSQL As String, ByVal dtr As DataRow) As Dictionary(Of String, Object)
         Dim dicParam As New Dictionary(Of String, Object)
         For Each oMatch As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(strSQL, "@(\w+)")
             If Not dicParam.ContainsKey(oMatch.Value) AndAlso dtr.Table.Columns.Contains(oMatch.Groups(1).Value) Then
@@ -734,7 +733,7 @@ Public Class CLD__STWO
     '-------------------------------------------------------------
     '--- Un DataSet con la tabella data sotto il nome che leggono i chiamanti
     '-------------------------------------------------------------
-    Protected Overridable Function CreaDataSet(ByVal dttTabella As DataTable, ByVal strNome As String) As DataSet
+    Public Overridable Function CreaDataSet(ByVal dttTabella As DataTable, ByVal strNome As String) As DataSet
         Dim dsRis As New DataSet
         dttTabella.TableName = strNome
         dsRis.Tables.Add(dttTabella)

@@ -407,7 +407,7 @@ Partial Public Class CLE__STWO
     '--- Immagine dell'articolo aggiunta al punto del documento, alta nAltezzaGif e larga in
     '--- proporzione; nessuna immagine se il percorso e' vuoto o il file non esiste
     '-------------------------------------------------------------
-    Private Sub AggiungiImmagine(ByRef MyRange As Microsoft.Office.Interop.Word.Range, ByVal strFile As String)
+    Public Overridable Sub AggiungiImmagine(ByRef MyRange As Microsoft.Office.Interop.Word.Range, ByVal strFile As String)
         Dim oShape As Microsoft.Office.Interop.Word.InlineShape
         Dim dRapporto As Decimal
         If strFile <> "" AndAlso System.IO.File.Exists(strFile) Then

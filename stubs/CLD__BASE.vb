@@ -51,13 +51,6 @@ Public Class CLD__BASE
         End Using
     End Function
 
-    Public Overridable Function EseguiPar(ByVal strSQL As String, ByVal dicParam As IDictionary(Of String, Object)) As Integer
-        Using dbCmd As New Mono.Data.Sqlite.SqliteCommand(strSQL, dbConn)
-            AggiungiParametri(dbCmd, dicParam)
-            Return dbCmd.ExecuteNonQuery()
-        End Using
-    End Function
-
     Private Sub AggiungiParametri(ByVal dbCmd As Mono.Data.Sqlite.SqliteCommand, ByVal oParam() As Object)
         ' Un solo argomento Nothing arriva come vettore Nothing: vale come un parametro nullo
         If oParam Is Nothing Then oParam = New Object() {Nothing}

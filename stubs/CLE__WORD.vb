@@ -17,8 +17,6 @@ Public Class CLE__WORD
     Public strNomeFileParams() As String = Nothing      ' Parametri passati a SetNomeFileDot e SetNomeFileDoc
     Public dWordVersion As Decimal = 16                 ' Versione del Word sostituto
 
-    Private bWordAperto As Boolean = False
-
     ' Una parte del corpo del modello: scritta una volta per documento o, fra {RIGHE} e {/RIGHE},
     ' una volta per riga dati
     Private Class ParteModello
@@ -31,12 +29,11 @@ Public Class CLE__WORD
 
     Public Overridable Function ApreWord() As Boolean
         ' Il Word sostituto è sempre disponibile
-        bWordAperto = True
-        Return bWordAperto
+        Return True
     End Function
 
     Public Overridable Sub ChiudeWord()
-        bWordAperto = False
+        ' Il Word sostituto non ha nulla da chiudere
     End Sub
 
     Public Overridable Function StampaWord(ByVal dttTable As DataTable, ByVal strModello As String, ByVal strFileOut As String, ByVal strCampiChiave As String, _

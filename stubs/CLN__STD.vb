@@ -83,34 +83,12 @@ Public Module CLN__STD
     End Function
 
     Private Function TrovaTipo(ByVal strClasse As String) As Type
-        ' Cerca tra gli assembly caricati, poi carica BE__STWO e SytaVan.Stubs dalla cartella di questo assembly
-        Dim tpClasse As Type = CercaTipoCaricato(strClasse)
-        If tpClasse IsNot Nothing Then Return tpClasse
-
-        Dim strDir As String = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
-        For Each strAssembly As String In New String() {"BE__STWO", "SytaVan.Stubs"}
-            Dim strFile As String = Path.Combine(strDir, strAssembly & ".dll")
-            If Not AssemblyCaricato(strAssembly) AndAlso File.Exists(strFile) Then
-                tpClasse = Reflection.Assembly.LoadFrom(strFile).GetType(strClasse)
-                If tpClasse IsNot Nothing Then Return tpClasse
-            End If
-        Next
-        Return Nothing
-    End Function
-
-    Private Function CercaTipoCaricato(ByVal strClasse As String) As Type
+        ' Cerca tra gli assembly caricati (BE__STWO e SytaVan.Stubs lo sono sempre)
         For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies
             Dim tpClasse As Type = oAssembly.GetType(strClasse)
             If tpClasse IsNot Nothing Then Return tpClasse
         Next
         Return Nothing
-    End Function
-
-    Private Function AssemblyCaricato(ByVal strAssembly As String) As Boolean
-        For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies
-            If oAssembly.GetName.Name = strAssembly Then Return True
-        Next
-        Return False
     End Function
 
     Public Function CheckInvokeCustomFunction(ByVal bCustomClass As Boolean, ByVal oChiamante As Object, ByVal oMetodo As Reflection.MethodBase, ByVal alParams As Collections.ArrayList, ByRef oRitorno As Object) As Boolean

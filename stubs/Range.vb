@@ -14,7 +14,7 @@ Namespace Global.Microsoft.Office.Interop.Word
         End Sub
 
         ' Il testo del range: i testi e le immagini nell'ordine in cui sono stati messi
-        Public Property Text As String
+        Public ReadOnly Property Text As String
             Get
                 Dim sbTesto As New System.Text.StringBuilder
                 For Each oParte As Object In lstParti
@@ -26,11 +26,6 @@ Namespace Global.Microsoft.Office.Interop.Word
                 Next
                 Return sbTesto.ToString
             End Get
-            Set(ByVal value As String)
-                ' Come in Word, assegnare il testo sostituisce tutto il contenuto del range
-                lstParti.Clear()
-                lstParti.Add(value)
-            End Set
         End Property
 
         ' Le immagini del range

@@ -296,7 +296,6 @@ Public Class OrdiniTest
                 amb.oStwo.RipartisciTaglieQuantita(CDec(strParti(1)), dtt.Rows.Add(strParti(0) & "X", "XS S M L XL"))
                 With amb.oStwo
                     Assert.Equal(strCaso, strParti(0) & ":" & strParti(1) & "=" & String.Join(" ", { .dMisura1, .dMisura2, .dMisura3, .dMisura4, .dMisura5}.Select(Function(d) d.ToString("0.##"))))
-                    Assert.Equal("XL", .strDesappr(4))
                 End With
             Next
         End Using

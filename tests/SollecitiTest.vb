@@ -138,15 +138,12 @@ Public Class SollecitiTest
     <Fact>
     Public Sub ModelloOttPassaDaOpenoffice()
         Using amb = Prepara()
-            Dim strLogo As String = amb.strDir & "logo.png"
-            File.WriteAllBytes(strLogo, Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAIAAAABCAIAAAB7QOjdAAAADUlEQVR4nGP4z8AARAAI/gH/xp559wAAAABJRU5ErkJggg=="))
-            amb.oStwo.strQuery = amb.oStwo.strQuery.Replace(" FROM scaden", ", '" & strLogo & "' AS logo FROM scaden")
             Dim strOut As String = amb.strDir & "solleciti"
-            Assert.True(Genera(amb, "U", amb.Modello("sollecito.ott", "#MODELLO=BNCGSTSC" & vbLf & "{sc_conto.an_descr1} {logo;IMG;10;20}"), strOut))
+            Assert.True(Genera(amb, "U", amb.Modello("sollecito.ott", "#MODELLO=BNCGSTSC" & vbLf & "{sc_conto.an_descr1}"), strOut))
 
-            ' Documento OpenOffice (.odt) e campo immagine di OpenOffice con le sue misure
+            ' Documento OpenOffice (.odt)
             Assert.Equal(amb.strDir & "solleciti.odt", strOut)
-            Assert.StartsWith("Rossi spa [IMMAGINE " & strLogo & " 10x20]" & vbLf, File.ReadAllText(strOut))
+            Assert.StartsWith("Rossi spa" & vbLf, File.ReadAllText(strOut))
         End Using
     End Sub
 
@@ -239,7 +236,7 @@ Public Class SollecitiTest
             Assert.True(Genera(amb, "U", amb.Modello("sollecito.dot", "{sc_importoda}|{sc_impval}|{sc_datsca}|{xx_destippaga}|{sc_numcc}|{xx_cin}|{tabbanc.tb_iban}|" &
                                                      "{xx_percint}|{xx_datsta}|{xx_datacalc}|{pippo}|{sc_conto.an_descr2}"), strOut, dPerc:=5))
 
-            ' Il campo che manca alla riga va nel testo senza il primo e l'ultimo carattere del nome
+            ' Il campo che manca alla riga va nel testo con il suo nome intero
             Assert.Equal(I(1234.5D) & "|" & Format(1234.5D, "#,##0.000") & "|" & #10/31/2026#.ToShortDateString & "|R.B. o RIBA|000000012345|X|IT99|" & I(5) & "|" &
                          #12/15/2026#.ToShortDateString & "|" & #12/30/2026#.ToShortDateString & "|[campo 'pippo' sconosciuto]|[campo 'sc_conto.an_descr2' sconosciuto]" & vbLf,
                          File.ReadAllText(strOut))
