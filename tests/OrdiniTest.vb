@@ -225,6 +225,11 @@ Public Class OrdiniTest
                                          " FROM movord JOIN testord ON td_numord = mo_numord JOIN artico ON ar_codart = mo_codart WHERE mo_codart = @mo_codart AND td_conto = @td_conto"
             Dim strDoc() As String = Genera(amb, "scheda.dot", "{xx_materiale} {xx_gesvar} {xx_quantita}: {xx_misura1} {xx_misura2} {xx_misura3}" & vbLf)
             Assert.Equal({"MAGLIA Maglia cotone 3T Bianchi srl N 20.0: 6.0 8.0 6.0" & vbLf, "MAGLIA Maglia cotone 3T Bianchi srl N 4.0: 0.0 3.0 1.0" & vbLf}, strDoc)
+            ' Due taglie: il resto di 4 o 5 pezzi da' alla prima taglia il resto meno 3
+            amb.Sql("INSERT INTO tabappr VALUES ('PROVA', '2T', 'S M')")
+            amb.Sql("UPDATE artico SET ar_codappr = '2T'")
+            strDoc = Genera(amb, "scheda.dot", "{xx_quantita}: {xx_misura1} {xx_misura2}" & vbLf)
+            Assert.Equal({"20.0: 8.0 12.0" & vbLf, "4.0: 1.0 3.0" & vbLf}, strDoc)
         End Using
     End Sub
 

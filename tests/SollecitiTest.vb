@@ -217,13 +217,13 @@ Public Class SollecitiTest
             Rata(amb, 1002, 31, "2026-11-15", 80, 2, "D", 1, 100, 1.5D)
             Dim strOut As String = amb.strDir & "solleciti.doc"
             Assert.True(Genera(amb, "U", amb.Modello("sollecito.dot", "#MODELLO=BNCGSTSC" & vbLf & "{RIGHE}" & vbLf & "{sc_numpar} {sc_importoda} {xx_impint}" & vbLf & "{/RIGHE}" & vbLf &
-                                                     "{xx_impinttot} {xx_totale} {xx_totalerate} {xx_impintins} | {xx_impintv} {xx_speinsv} {xx_totalev}"),
+                                                     "{xx_impinttot} {xx_totale} {xx_totalerate} {xx_impintins} | {xx_impintv} {xx_speinsv} {xx_impintinsv} {xx_totalev}"),
                                strOut, bCalcInt:=True, dPerc:=5))
 
             ' Interessi semplici al 5% sui giorni di ritardo; le spese in valuta al cambio della rata
             Assert.Equal("15 " & I(1000) & " 8.22" & vbLf & "16 " & I(-200) & " -0.82" & vbLf & "17 " & I(50) & " 0.00" & vbLf &
-                         "7.40 " & I(859.4D) & " " & I(850) & " 50.00 | 0.000 0.000 0.000" & vbLf & Chr(12) & vbLf &
-                         "31 " & I(80) & " 0.49" & vbLf & "0.49 " & I(82.49D) & " " & I(80) & " 82.00 | 0.616 3.000 103.616" & vbLf, File.ReadAllText(strOut))
+                         "7.40 " & I(859.4D) & " " & I(850) & " 50.00 | 0.000 0.000 0.000 0.000" & vbLf & Chr(12) & vbLf &
+                         "31 " & I(80) & " 0.49" & vbLf & "0.49 " & I(82.49D) & " " & I(80) & " 82.00 | 0.616 3.000 103.000 103.616" & vbLf, File.ReadAllText(strOut))
         End Using
     End Sub
 
