@@ -48,7 +48,7 @@ Partial Public Class CLE__STWO
             ' example, "ord.doc" with ".docx" becomes "ord.docx", and a name without a dot just
             ' gets the extension appended.
             If strTipofile = "U" Then
-                If strFileOut.LastIndexOf(".") = -1 Then
+                If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
                     strFileOut = strFileOut & strTipoFileDaProdurre
                 Else
                     strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strTipoFileDaProdurre

@@ -297,7 +297,7 @@ Partial Public Class CLE__STWO
                 ' The extension always follows the template's version, not what the user typed.
                 ' With ".docx" chosen, "report" becomes "report.docx" and "C:\out\rep.doc" becomes
                 ' "C:\out\rep.docx".
-                If strFileOut.LastIndexOf(".") = -1 Then
+                If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
                     strFileOut = strFileOut & strEstenzione
                 Else
                     strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strEstenzione

@@ -28,7 +28,7 @@ Partial Public Class CLE__STWO
 
 			' Forces the extension that matches the template. For example, with strExt ".docx",
 			' "quote.txt" becomes "quote.docx".
-			If strDoc.LastIndexOf(".") = -1 Then
+			If strDoc.LastIndexOf(".") <= strDoc.LastIndexOf("\") Then
 				strDoc &= strExt
 			Else
 				strDoc = strDoc.Substring(0, strDoc.LastIndexOf(".")) & strExt

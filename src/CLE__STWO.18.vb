@@ -101,7 +101,7 @@ Partial Public Class CLE__STWO
             ' the returned extension, and a name without a dot just gets the extension appended.
             strExt = RitornaExtByVers(strMod)
 
-            If strDoc.LastIndexOf(".") = -1 Then
+            If strDoc.LastIndexOf(".") <= strDoc.LastIndexOf("\") Then
                 strDoc = strDoc & strExt
             Else
                 strDoc = strDoc.Substring(0, strDoc.LastIndexOf(".")) & strExt

@@ -120,7 +120,7 @@ Partial Public Class CLE__STWO
 			' placed under OfficeDir.
 			If strTipofile = "U" Then 'Word
 				strExt = RitornaExtByVers(strModello)
-				If strFileOut.LastIndexOf(".") = -1 Then
+				If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
 					strFileOut &= strExt
 				Else
 					strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strExt

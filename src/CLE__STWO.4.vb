@@ -182,7 +182,7 @@ Partial Public Class CLE__STWO
             ' The output extension always follows the template version. For example "out.txt" with
             ' a .docx result becomes "out.docx", and a name without a dot just gets the extension
             ' appended.
-            If strFileOut.LastIndexOf(".") = -1 Then
+            If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
                 strFileOut = strFileOut + strExt
             Else
                 strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) + strExt

@@ -312,7 +312,7 @@ Partial Public Class CLE__STWO
       If strTipofile = "U" Then
         ' In single-file mode the extension always follows the template. For example, with ".docx"
         ' from RitornaExtByVers, both "lettera" and "lettera.txt" become "lettera.docx".
-        If strFileOut.LastIndexOf(".") = -1 Then
+        If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
           strFileOut = strFileOut + strExtDot
         Else
           strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) + strExtDot

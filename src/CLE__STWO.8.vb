@@ -76,7 +76,7 @@ Partial Public Class CLE__STWO
             If strTipofile = "U" Then
                 ' Only merge output gets the template's extension, whether or not one was given.
                 ' For example, "lettera" or "lettera.txt" with ".docx" both become "lettera.docx".
-                If strFileOut.LastIndexOf(".") = -1 Then
+                If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
                     strFileOut = strFileOut & strDot
                 Else
                     strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strDot

@@ -155,6 +155,14 @@ Public Class CrmTest
             Assert.Contains("stampe.PDF", strMail)
             Assert.Equal("operatore@prova.it", amb.oApp.User.Nome)
             Assert.Equal("SEND_____: Inizio invio documenti" & vbLf & "PUBBLICA_:", amb.Messaggi())
+
+            ' Il punto nel nome della cartella non e' l'estensione del file
+            Directory.CreateDirectory(amb.strDir & "v1.0")
+            strOut = amb.strDir & "v1.0\stampe"
+            Assert.True(amb.oStwo.GeneraFileBncrstam("U", amb.strDir & "stampa.dot", strOut, False, "2026-12-15", False, " ", "", False, False, strErr, False, False, "L", False, False,
+                                                     "", "", "", 0, 0, 0, "", 0, "", 0D, "", 0, 0, False, "", False, 0, False))
+            Assert.Equal(amb.strDir & "v1.0\stampe.doc", strOut)
+            Assert.True(File.Exists(strOut))
         End Using
     End Sub
 

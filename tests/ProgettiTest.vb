@@ -65,6 +65,13 @@ Public Class ProgettiTest
             Dim strCartella As String = amb.strDir & "out\"
             Assert.True(Prog(amb, "M", amb.strDir & "commesse.dot", strCartella, 2))
             Assert.Equal("Prot. 2026/A/2 doc OFF" & vbLf & "7 Capannone Rossi spa" & vbLf, File.ReadAllText(strCartella & "commesse.doc"))
+
+            ' Il punto nel nome della cartella non e' l'estensione del file
+            Directory.CreateDirectory(amb.strDir & "v1.0")
+            strOut = amb.strDir & "v1.0\commesse"
+            Assert.True(Prog(amb, "U", amb.strDir & "commesse.dot", strOut, 3))
+            Assert.Equal(amb.strDir & "v1.0\commesse.doc", strOut)
+            Assert.True(File.Exists(strOut))
         End Using
     End Sub
 
