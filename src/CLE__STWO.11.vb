@@ -143,7 +143,7 @@ Partial Public Class CLE__STWO
                 Case "tm_banc2"
                     strValore = NTSCStr(dr("tm_banc2"))
                 Case "tm_ultagg"
-                    strValore = NTSCDate(dr("tm_ultagg")).ToString("dd/MM/yy hh:mm:ss")
+                    strValore = NTSCDate(dr("tm_ultagg")).ToString("dd/MM/yy HH:mm:ss")
                 Case "tm_codiva_1"
                     strValore = NTSCStr(dr("tm_codiva_1"))
                 Case "tm_codiva_2"

@@ -259,8 +259,11 @@ Partial Public Class CLE__STWO
       Next
 
       ' Any failure in this block is ignored, so the size split above is kept. strMateriale,
-      ' strGesvar and dQuantita keep whatever they held before the failing step, possibly from an
-      ' earlier call.
+      ' strGesvar and dQuantita start empty here, so a failing step leaves only what this call
+      ' read, never the values of an earlier call.
+      strMateriale = ""
+      strGesvar = ""
+      dQuantita = 0
       Try
 
         oCldStwo.TaglieQuantitaRagg(strSQLTaglieRagg, dtr, dsTaglieRagg)

@@ -90,13 +90,13 @@ Partial Public Class CLE__STWO
             If strCampoTmp = "nnr_codart.ar_gif1" Then strCampoTmp = "ar_gif1"
             If strCampoTmp = "nnr_codart.ar_gif2" Then strCampoTmp = "ar_gif2"
 
-            ' When options follow the name, parts 2 and 3 carry the image size into the rebuilt
+            ' When both sizes follow the name, parts 2 and 3 carry the image size into the rebuilt
             ' field. For example, "{mo_codart.ar_gif1;IMG;40;30}" becomes "{ar_gif1;IMG;40;30}".
-            If strSpezzataCampoOFF.Length > 1 Then
+            If strSpezzataCampoOFF.Length > 3 Then
                 'Nel caso differente è solo su Excel
                 strCampo = "{" & strCampoTmp & ";IMG;" & strSpezzataCampoOFF(2) & ";" & strSpezzataCampoOFF(3) & "}"
             Else
-                ' A bare field gets nAltezzaGif as both sizes.
+                ' A field without both sizes gets nAltezzaGif as both sizes.
                 strCampo = "{" & strCampoTmp & ";IMG;" & nAltezzaGif.ToString & ";" & nAltezzaGif.ToString & "}"
             End If
             strImage = MyBase.StampaOpenoffice_SostituisciCampoIMG(dtr, strCampo, strDocDir)

@@ -11,9 +11,9 @@ Partial Public Class CLE__STWO
     ''' </summary>
     Public Overridable Function LeggiPercorsi() As Boolean
         Try
-            Me.LeggiCartella_per_documenti()
-            Me.LeggiNomeSottocartella()
-            Me.LeggiNomeSottocartellaIn()
+            If Not Me.LeggiCartella_per_documenti() Then Return False
+            If Not Me.LeggiNomeSottocartella() Then Return False
+            If Not Me.LeggiNomeSottocartellaIn() Then Return False
             Return True
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then
