@@ -1,6 +1,4 @@
 Imports SytaVan.CLN__STD
-Imports SytaVan.CLE__STD
-Imports SytaVan.CLN__SQL
 Partial Public Class CLE__STWO
     Inherits CLE__WORD
     ''' <summary>

@@ -1,7 +1,5 @@
 Imports SytaVan.CLN__STD
 Imports System.reflection
-Imports SytaVan.Strumenti.Word
-Imports SytaVan.Lettere.Publisher
 Imports SytaVan.CLE__APP
 Imports System
 Imports System.IO

@@ -1,7 +1,6 @@
 Imports System.io
 Imports System.Data.SqlClient
 Imports SytaVan.CLN__STD
-Imports SytaVan.CLN__SQL
 Imports System.Data
 
 

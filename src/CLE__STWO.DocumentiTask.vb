@@ -1,8 +1,6 @@
 Imports System.data
 Imports System.data.OleDb
-Imports BE__SEND
 Imports SytaVan.CLN__STD
-Imports SytaVan.CLDP__GEST
 Imports System
 
 Partial Public Class CLE__STWO

@@ -1,12 +1,6 @@
-Imports BE__FRWK.SytaVan
 Imports System
 Imports System.Data
 Imports Microsoft.Office.Interop
-Imports BD__BASE.SytaVan
-Imports BD__STWO.SytaVan
-Imports BE__WORD.SytaVan
-Imports BE__SEND.SytaVan
-Imports BN__STD.SytaVan
 Partial Public Class CLE__STWO
 	Inherits CLE__WORD
 #Region "Enumerazioni globali"

@@ -1,15 +1,11 @@
 Imports System.Reflection
 Imports SytaVan.CLN__STD
-Imports SytaVan.CLN__STRING
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
-Imports SytaVan.CLN__CONSTANTS
 Imports System.IO
 Imports System.Linq
 Imports SytaVan.CLE__WORD
-Imports SytaVan.Script
 Imports System.Security.Cryptography.X509Certificates
-Imports SytaVan.BNCRIP
 Imports Microsoft.VisualBasic
 Imports System.Math
 

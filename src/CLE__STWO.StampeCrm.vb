@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports SytaVan.CLN__STD
-Imports SytaVan.CLA__APP
 Imports System.Reflection
 Imports System.IO
 Imports Microsoft.Office.Interop
