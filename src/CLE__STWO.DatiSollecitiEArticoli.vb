@@ -158,13 +158,12 @@ Partial Public Class CLE__STWO
         Try
             ' Custom-class hook. The array order must match the parameter list, because indexes 1
             ' and 13 are read back into the ByRef strFileOut and strSendErrors.
-            Dim r429_Params As Object() = New Object() {strModello, strFileOut, bModifWordAfter, strDtElab, bSend, strSendTipo, strSendOggetto, bSendRiceviconferma, _
-                                                   nOrdinamento, bRaggruppa, nTipoRaggruppamento, bSaltoPagina, lContoCf, strSendErrors, bModaleOutlook, bConvPdf}
-            Dim Arr429_Params As New ArrayList(r429_Params)
-            Dim r429_Return As Object = Nothing
-            If CLN__STD.CheckInvokeCustomFunction(Me.CustomClass, Me, MethodInfo.GetCurrentMethod, Arr429_Params, r429_Return) Then
-                strFileOut = CLN__STD.NTSCStr(Arr429_Params(1)) : strSendErrors = CLN__STD.NTSCStr(Arr429_Params(13))
-                Return CBool(r429_Return)
+            Dim oParams As New ArrayList(New Object() {strModello, strFileOut, bModifWordAfter, strDtElab, bSend, strSendTipo, strSendOggetto, bSendRiceviconferma, _
+                                                   nOrdinamento, bRaggruppa, nTipoRaggruppamento, bSaltoPagina, lContoCf, strSendErrors, bModaleOutlook, bConvPdf})
+            Dim oRetCustom As Object = Nothing
+            If CLN__STD.CheckInvokeCustomFunction(Me.CustomClass, Me, MethodInfo.GetCurrentMethod, oParams, oRetCustom) Then
+                strFileOut = CLN__STD.NTSCStr(oParams(1)) : strSendErrors = CLN__STD.NTSCStr(oParams(13))
+                Return CBool(oRetCustom)
             End If
             If TestPreElaboraBnmglsar(strModello, strFileOut, bModifWordAfter, strDtElab) = False Then Return False
 

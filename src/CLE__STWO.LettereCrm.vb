@@ -225,8 +225,8 @@ Partial Public Class CLE__STWO
     Dim dtbDatiDot As New DataTable
     Dim dtbDx As New DataTable
     Dim strWhere As String
-    Dim obj As Object = Nothing
-    Dim strErore As String = ""
+    Dim oSendTmp As Object = Nothing
+    Dim strErr As String = ""
     Dim strCampoOrderBy As String
     Dim strExtDot As String = ""
 
@@ -281,10 +281,10 @@ Partial Public Class CLE__STWO
         Return CBool(ret)
       End If
 
-      ' With the NoPageBreak setting at its default of "0", bNoPagebreak is True, and any non-zero
+      ' With the NoPageBreak setting at its default of "0", bSaltoPagina is True, and any non-zero
       ' setting makes it False. The value is passed unchanged to both StampaOpenoffice and
       ' StampaWord.
-      Dim bNoPagebreak As Boolean = Not CBool(oCldStwo.GetSettingBus("BS--LSEL", "OPZIONI", ".", "NoPageBreak", "0", " ", "0"))
+      Dim bSaltoPagina As Boolean = Not CBool(oCldStwo.GetSettingBus("BS--LSEL", "OPZIONI", ".", "NoPageBreak", "0", " ", "0"))
 
       ' These copies let other members of this instance read the options of the current run. Each
       ' call overwrites the values left by the previous one.
@@ -357,7 +357,7 @@ Partial Public Class CLE__STWO
       ' .dotx template goes there only when the DOTX_No_Word setting is not 0. The setting's
       ' default of -1 sends .dotx to OpenOffice too. Every other template is filled through Word.
       If strModello.Substring(strModello.Length - 4).ToUpper = ".OTT" Or strModello.Substring(strModello.Length - 5).ToUpper = ".DOTX" And CLN__STD.NTSCInt(oCldStwo.GetSettingBus("OPZIONI", ".", ".", "DOTX_No_Word", "-1", " ", "-1")) <> 0 Then
-        StampaOpenoffice(dtbSorgente, strModello, strFileOut, strWhere, bAnnoSerie, bNoPagebreak, bModifWordAfter, strCampoOrderBy, dtbDx)
+        StampaOpenoffice(dtbSorgente, strModello, strFileOut, strWhere, bAnnoSerie, bSaltoPagina, bModifWordAfter, strCampoOrderBy, dtbDx)
         ' The close-the-editor message is raised only when editing and sending are both requested.
         ' Its wording follows the template type.
         If bModifWordAfter Then
@@ -372,7 +372,7 @@ Partial Public Class CLE__STWO
       Else
         ' If ApreWord returns False, nothing is printed, but the CRM steps below still run.
         If ApreWord() Then
-          StampaWord(dtbSorgente, strModello, strFileOut, strWhere, bAnnoSerie, bNoPagebreak, bModifWordAfter, strCampoOrderBy, dtbDx)
+          StampaWord(dtbSorgente, strModello, strFileOut, strWhere, bAnnoSerie, bSaltoPagina, bModifWordAfter, strCampoOrderBy, dtbDx)
           If bModifWordAfter Then
             If bSend Then
               ThrowRemoteEvent(New NTSEventArgs("MSG_EXCLAMATION", oApp.Tr(Me, 128738053271189646, "Chiudere Microsoft WORD e questa finestra al termine delle modifiche da eseguire su word per far partire l'invio automatico del file")))
@@ -426,13 +426,13 @@ Partial Public Class CLE__STWO
         ' Returning False here happens after the documents have been generated and
         ' GeneraOpportunCract and ScriviCract have already run, so calling again would run those
         ' steps again.
-        If Not CLN__STD.NTSIstanziaDll(oApp.ServerDir, oApp.NetDir, "BE__STWO", "BE__SEND", obj, strErore, False, "", "") Then
-          If strErore <> "" Then
-            ThrowRemoteEvent(New NTSEventArgs("", strErore))
+        If Not CLN__STD.NTSIstanziaDll(oApp.ServerDir, oApp.NetDir, "BE__STWO", "BE__SEND", oSendTmp, strErr, False, "", "") Then
+          If strErr <> "" Then
+            ThrowRemoteEvent(New NTSEventArgs("", strErr))
           End If
           Return False
         End If
-        oSend = CType(obj, CLE__SEND)
+        oSend = CType(oSendTmp, CLE__SEND)
         AddHandler oSend.RemoteEvent, AddressOf GestisciEventiEntity
 
         oSend.Init(oApp, Nothing, Nothing, "", False, "", "")
@@ -446,22 +446,22 @@ Partial Public Class CLE__STWO
               End If
             End If
             strFiledapubbl = CLN__STD.NTSCStr(drCnv("file")).Trim
-            Dim esteFile As String
+            Dim strExtFile As String
 
             ' The last four characters, upper-cased, pick the converter: ".DOC", "DOCX" for
             ' ".docx", or ".ODT". For example, "C:\out\a.docx" becomes "C:\out\a.PDF". Any other
             ' extension leaves the path as it is, only trimmed. A value shorter than four
             ' characters makes Substring throw and ends the run in the Catch.
-            esteFile = strFiledapubbl.Substring(strFiledapubbl.Length - 4).ToUpper
-            If esteFile = ".DOC" Then
+            strExtFile = strFiledapubbl.Substring(strFiledapubbl.Length - 4).ToUpper
+            If strExtFile = ".DOC" Then
               'Lo trasformo in pdf per poter registrare file pdf nella versione pubblicata
               strFiledapubbl = strFiledapubbl.Substring(0, strFiledapubbl.Length - 4) & ".PDF"
               DocToPdf(CLN__STD.NTSCStr(drCnv("file")), strFiledapubbl)
-            ElseIf esteFile = "DOCX" Then
+            ElseIf strExtFile = "DOCX" Then
               'Lo trasformo in pdf per poter registrare file pdf nella versione pubblicata
               strFiledapubbl = strFiledapubbl.Substring(0, strFiledapubbl.Length - 5) & ".PDF"
               DocToPdf(CLN__STD.NTSCStr(drCnv("file")), strFiledapubbl)
-            ElseIf esteFile = ".ODT" Then
+            ElseIf strExtFile = ".ODT" Then
               'Lo trasformo in pdf per poter registrare file pdf nella versione pubblicata
               strFiledapubbl = strFiledapubbl.Substring(0, strFiledapubbl.Length - 4) & ".PDF"
               OdtToPdf(CLN__STD.NTSCStr(drCnv("file")), strFiledapubbl)

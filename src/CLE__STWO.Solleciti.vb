@@ -59,8 +59,8 @@ Partial Public Class CLE__STWO
 		Dim dttTemp As New DataTable
 		Dim n As Integer = 0
 		Dim i As Integer = 0
-		Dim oDittaStd As Object = Nothing
-		Dim strDittaStdPath As String = ""
+		Dim oSendTmp As Object = Nothing
+		Dim strErr As String = ""
 		Dim strExt As String = ""
 		Dim strFileSpe As String = ""
 		Dim strNomeUtente As String = oApp.User.Nome
@@ -186,13 +186,13 @@ Partial Public Class CLE__STWO
 
 			If bSend Then
 				ThrowRemoteEvent(New NTSEventArgs("SEND_____: Inizio invio documenti", ""))
-				If NTSIstanziaDll(oApp.ServerDir, oApp.NetDir, "BE__STWO", "BE__SEND", oDittaStd, strDittaStdPath, False, "", "") = False Then
-					If strDittaStdPath <> "" Then
-						Me.ThrowRemoteEvent(New NTSEventArgs("", strDittaStdPath))
+				If NTSIstanziaDll(oApp.ServerDir, oApp.NetDir, "BE__STWO", "BE__SEND", oSendTmp, strErr, False, "", "") = False Then
+					If strErr <> "" Then
+						Me.ThrowRemoteEvent(New NTSEventArgs("", strErr))
 					End If
 					Return False
 				End If
-				oSend = CType(oDittaStd, CLE__SEND)
+				oSend = CType(oSendTmp, CLE__SEND)
 				AddHandler oSend.RemoteEvent, AddressOf GestisciEventiEntity
 				oSend.Init(oApp, Nothing, Nothing, "", False, "", "")
 				' These columns carry the document reference and recipient that the send step

@@ -19,7 +19,7 @@ Partial Public Class CLE__STWO
 
 
         Dim dttCampi, dttFileGenerati, dttDati As New Data.DataTable
-        Dim CurrentClass As Object = Nothing
+        Dim oRetCustom As Object = Nothing
         ' The user name is saved before anything else, so the Finally block can restore it after
         ' it is swapped for the certified address.
         Dim strUtente As String = oApp.User.Nome
@@ -28,7 +28,7 @@ Partial Public Class CLE__STWO
 
             '*** codice del filtro per personalizzazione Sub classi.
 
-            Dim myArrayObjTmp As Collections.ArrayList = New Collections.ArrayList( _
+            Dim oParams As Collections.ArrayList = New Collections.ArrayList( _
             New Object() {strTipofile, strModello, strFileOut, bModifWordAfter, strDtElab, bSend, strSendTipo, strSendOggetto, bSendRiceviconferma, bSendAgente, strSendErrors, bStawGeneraOpportun, bStawGeneraCract, strElseTipocl, bStawckRuolodest, bStawckDestconruolo, _
             strStawOp_Oggetto, strStawOp_Codart, strStawOp_Opinc, nStawOp_Codperv, nStawOp_Codtopp, nStawOp_Codcamp, strStawCa_Oggetto, nStawCa_Codtaco, _
             strStawCa_Dataperv, dStawCa_Oraprev, strStawCa_Opincpr, lModuliDittaDitt, lModuliExtDittaDitt, bStawScriviCract, strStawCodruolo, bModaleOutlook, lModuliSupDittaDitt, bConvPdf})
@@ -37,10 +37,10 @@ Partial Public Class CLE__STWO
             ' A subclass hook can take over the whole call. The array holds copies of the
             ' arguments, so the ByRef outputs are read back from slots 2 (strFileOut) and 10
             ' (strSendErrors). The array order must stay identical to the parameter order.
-            If CLN__STD.CheckInvokeCustomFunction(CustomClass, Me, MethodBase.GetCurrentMethod(), myArrayObjTmp, CurrentClass) Then
-                strFileOut = NTSCStr(myArrayObjTmp(2))
-                strSendErrors = NTSCStr(myArrayObjTmp(10))
-                Return CBool(CurrentClass)
+            If CLN__STD.CheckInvokeCustomFunction(CustomClass, Me, MethodBase.GetCurrentMethod(), oParams, oRetCustom) Then
+                strFileOut = NTSCStr(oParams(2))
+                strSendErrors = NTSCStr(oParams(10))
+                Return CBool(oRetCustom)
             End If
 
             ' These fields are set before the pre-test, so they keep this call's values even when
@@ -69,16 +69,16 @@ Partial Public Class CLE__STWO
             dtStswDataElab = NTSCDate(strDtElab)
 
             '*** Recupera Estensione di default del modello
-            Dim strDot As String = RitornaExtByVers(strModello)
+            Dim strExt As String = RitornaExtByVers(strModello)
 
             '*** Se tipo file = "U" aggiunge estensione a Fileout se non gia forzato
             If strTipofile = "U" Then
                 ' Only merge output gets the template's extension, whether or not one was given.
                 ' For example, "lettera" or "lettera.txt" with ".docx" both become "lettera.docx".
                 If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
-                    strFileOut = strFileOut & strDot
+                    strFileOut = strFileOut & strExt
                 Else
-                    strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strDot
+                    strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strExt
                 End If
             End If
 
@@ -153,18 +153,18 @@ Partial Public Class CLE__STWO
 
 
                 '****Aggiunge informazioni sugli allegati da inviare
-                Dim objCom As Object = Nothing
-                Dim strComErr As String = ""
+                Dim oSendTmp As Object = Nothing
+                Dim strErr As String = ""
                 ' The sender is loaded at run time. If loading fails, the call returns False, but
                 ' opportunities and contacts have already been written.
-                If Not CLN__STD.NTSIstanziaDll(oApp.ServerDir, oApp.NetDir, "BE__STWO", "BE__SEND", objCom, strComErr, False, "", "") Then
-                    If strComErr <> "" Then
-                        ThrowRemoteEvent(New NTSEventArgs("", strComErr))
+                If Not CLN__STD.NTSIstanziaDll(oApp.ServerDir, oApp.NetDir, "BE__STWO", "BE__SEND", oSendTmp, strErr, False, "", "") Then
+                    If strErr <> "" Then
+                        ThrowRemoteEvent(New NTSEventArgs("", strErr))
                     End If
                     Return False
                 End If
 
-                oSend = DirectCast(objCom, CLE__SEND)
+                oSend = DirectCast(oSendTmp, CLE__SEND)
 
 
                 AddHandler oSend.RemoteEvent, AddressOf GestisciEventiEntity
@@ -180,25 +180,25 @@ Partial Public Class CLE__STWO
                                 Continue For
                             End If
                         End If
-                        strComErr = NTSCStr(oDtrConto("file")).Trim
-                        Dim dExte As String
+                        Dim strFilePdf As String = NTSCStr(oDtrConto("file")).Trim
+                        Dim strExtFile As String
 
                         ' The last four characters are compared, so ".docx" shows up as "DOCX"
                         ' without the dot. For example, "a.docx" becomes "a.PDF".
-                        dExte = strComErr.Substring(strComErr.Length - 4).ToUpper
-                        If dExte = ".DOC" Then
-                            strComErr = strComErr.Substring(0, strComErr.Length - 4) & ".PDF"
-                            DocToPdf(NTSCStr(oDtrConto("file")), strComErr)
-                        ElseIf dExte = "DOCX" Then
-                            strComErr = strComErr.Substring(0, strComErr.Length - 5) & ".PDF"
-                            DocToPdf(NTSCStr(oDtrConto("file")), strComErr)
-                        ElseIf dExte = ".ODT" Then
-                            strComErr = strComErr.Substring(0, strComErr.Length - 4) & ".PDF"
-                            OdtToPdf(NTSCStr(oDtrConto("file")), strComErr)
+                        strExtFile = strFilePdf.Substring(strFilePdf.Length - 4).ToUpper
+                        If strExtFile = ".DOC" Then
+                            strFilePdf = strFilePdf.Substring(0, strFilePdf.Length - 4) & ".PDF"
+                            DocToPdf(NTSCStr(oDtrConto("file")), strFilePdf)
+                        ElseIf strExtFile = "DOCX" Then
+                            strFilePdf = strFilePdf.Substring(0, strFilePdf.Length - 5) & ".PDF"
+                            DocToPdf(NTSCStr(oDtrConto("file")), strFilePdf)
+                        ElseIf strExtFile = ".ODT" Then
+                            strFilePdf = strFilePdf.Substring(0, strFilePdf.Length - 4) & ".PDF"
+                            OdtToPdf(NTSCStr(oDtrConto("file")), strFilePdf)
                         End If
                         ' The row now points to the PDF. Files with other extensions keep their
                         ' path, trimmed.
-                        oDtrConto("file") = strComErr
+                        oDtrConto("file") = strFilePdf
                     Next
                 End If
 
