@@ -269,14 +269,14 @@ Partial Public Class CLE__STWO
 
         'Variabili propedeutiche allo svuotamento della tabella tb_temp delle variabili...
         'per l'Open Office
-        Dim dtbBnorconf As New DataTable
+        Dim dtbBnpmprog As New DataTable
         Dim lNumeroTitoliTabella As Integer = 0
         Dim lIdxTitoloTabella As Integer = 0
         Dim dtbVariabiliPresente As New DataTable
         Dim dtbVariabiliParent As New DataTable
         Dim arrDyn As Object = Nothing
         Dim strNomeFile As String = ""
-        Dim strEstenzione As String = "" 'Open Office/Word
+        Dim strExt As String = "" 'Open Office/Word
         'Variabili propedeutiche allo svuotamento della tabella tb_temp delle variabili
 
         Try
@@ -292,15 +292,15 @@ Partial Public Class CLE__STWO
 
             ' SE GENERAZIONE DI DOCUMENTI
             If strTipofile = "U" Then
-                strEstenzione = RitornaExtByVers(strModello)
+                strExt = RitornaExtByVers(strModello)
 
                 ' The extension always follows the template's version, not what the user typed.
                 ' With ".docx" chosen, "report" becomes "report.docx" and "C:\out\rep.doc" becomes
                 ' "C:\out\rep.docx".
                 If strFileOut.LastIndexOf(".") <= strFileOut.LastIndexOf("\") Then
-                    strFileOut = strFileOut & strEstenzione
+                    strFileOut = strFileOut & strExt
                 Else
-                    strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strEstenzione
+                    strFileOut = strFileOut.Substring(0, strFileOut.LastIndexOf(".")) & strExt
                 End If
 
                 ' Names with no drive colon and no "\\" are placed under oApp.OfficeDir. The
@@ -312,7 +312,7 @@ Partial Public Class CLE__STWO
             End If
 
             'Estrazione dei dati per documenti Custom
-            If Not oCldStwo.GetDataBnpmprog(strDittaCorrente, strQuery, strSelectEx, dtbBnorconf, bModPm,
+            If Not oCldStwo.GetDataBnpmprog(strDittaCorrente, strQuery, strSelectEx, dtbBnpmprog, bModPm,
                                             lDacomm, lAcomm, lCliente,
                                             strTipocomm, bStatocomm0, bStatocomm1, bStatocomm2, bStatocomm3, bStatocomm4,
                                             strTipoprev, bStatoprev0, bStatoprev1, bStatoprev2, bStatoprev3, bStatoprev4, bStatoprev5,
@@ -321,7 +321,7 @@ Partial Public Class CLE__STWO
             End If
 
             ' An empty extraction stops before any template is opened.
-            If dtbBnorconf.Rows.Count = 0 Then
+            If dtbBnpmprog.Rows.Count = 0 Then
                 ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 129491681434656015, "Nessun documento da stampare")))
                 Return False
             End If
@@ -331,10 +331,10 @@ Partial Public Class CLE__STWO
             If strModello.Substring(strModello.Length - 4).ToUpper = ".OTT" Or
                 (strModello.Substring(strModello.Length - 5).ToUpper = ".DOTX" And NTSCInt(oCldStwo.GetSettingBus("OPZIONI", ".", ".", "DOTX_No_Word", "-1", " ", "-1")) <> 0) Then
 
-                StampaOpenoffice(dtbBnorconf, strModello, strFileOut, "tb_codprog", True, True, bModifWordAfter, "tb_codprog", dtbVariabiliPresente)
+                StampaOpenoffice(dtbBnpmprog, strModello, strFileOut, "tb_codprog", True, True, bModifWordAfter, "tb_codprog", dtbVariabiliPresente)
             Else
                 ' Word prints only when ApreWord returns True.
-                If ApreWord() Then StampaWord(dtbBnorconf, strModello, strFileOut, "tb_codprog", True, True, bModifWordAfter, "tb_codprog", dtbVariabiliPresente)
+                If ApreWord() Then StampaWord(dtbBnpmprog, strModello, strFileOut, "tb_codprog", True, True, bModifWordAfter, "tb_codprog", dtbVariabiliPresente)
             End If
 
 

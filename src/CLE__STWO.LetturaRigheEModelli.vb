@@ -11,11 +11,11 @@ Partial Public Class CLE__STWO
     ''' numbers into the xx_ columns of the row.
     ''' </summary>
     Public Overrides Sub StampaWordAfterReadRow(ByRef dttTable As DataTable, ByVal nRow As Integer)
-        Dim dsRow As DataRow
+        Dim dtrRow As DataRow
         Dim strTipocl As String
         Dim strTipoAtt As String
         Dim dttLead As New DataTable
-        Dim dsCact As DataSet = Nothing
+        Dim dsCract As DataSet = Nothing
         Dim dsTabtaco As DataSet = Nothing
         Dim bIsInteressi As Boolean
         Dim lCodStawck As Integer
@@ -25,9 +25,9 @@ Partial Public Class CLE__STWO
 
         bIsInteressi = False
         Try
-            dsRow = dttTable.Rows(nRow)
+            dtrRow = dttTable.Rows(nRow)
             If (dttTable.Columns.Contains("an_tipo") And dttTable.Columns.Contains("sc_darave")) Then
-                If (NTSCStr(dsRow("an_tipo")) = "C" And NTSCStr(dsRow("sc_darave")) = "A") Or (NTSCStr(dsRow("an_tipo")) = "F" And NTSCStr(dsRow("sc_darave")) = "D") Then
+                If (NTSCStr(dtrRow("an_tipo")) = "C" And NTSCStr(dtrRow("sc_darave")) = "A") Or (NTSCStr(dtrRow("an_tipo")) = "F" And NTSCStr(dtrRow("sc_darave")) = "D") Then
                     bIsInteressi = True
                 End If
             End If
@@ -66,29 +66,29 @@ Partial Public Class CLE__STWO
                             ' 4.11, rounded to the decimals from TrovaNdec(0). Customer rows in
                             ' avere and supplier rows in dare have their sign flipped, so they
                             ' accrue positive interest.
-                            dInteressi = Math.Round(((NTSCDec(dsRow("sc_importoda")) * -1 * (DateDiff("d", NTSCDate(dsRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500), oCldStwo.TrovaNdec(0))
+                            dInteressi = Math.Round(((NTSCDec(dtrRow("sc_importoda")) * -1 * (DateDiff("d", NTSCDate(dtrRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500), oCldStwo.TrovaNdec(0))
                         Else
-                            dInteressi = Math.Round(((NTSCDec(dsRow("sc_importoda")) * (DateDiff("d", NTSCDate(dsRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500), oCldStwo.TrovaNdec(0))
+                            dInteressi = Math.Round(((NTSCDec(dtrRow("sc_importoda")) * (DateDiff("d", NTSCDate(dtrRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500), oCldStwo.TrovaNdec(0))
                         End If
                     End If
                 End If
                 If bIsInteressi Then
                     ' dTotale runs across all rows of the same document: amount plus collection
                     ' fees plus interest, with the same sign rule as the interest.
-                    dTotale = dTotale + (NTSCDec(dsRow("sc_importoda")) * -1 + NTSCDec(dsRow("sc_speins")) * -1 + dInteressi)
-                    dTotaleRate = dTotaleRate + (NTSCDec(dsRow("sc_importoda")) * -1)
+                    dTotale = dTotale + (NTSCDec(dtrRow("sc_importoda")) * -1 + NTSCDec(dtrRow("sc_speins")) * -1 + dInteressi)
+                    dTotaleRate = dTotaleRate + (NTSCDec(dtrRow("sc_importoda")) * -1)
                 Else
-                    dTotale = dTotale + (NTSCDec(dsRow("sc_importoda")) + NTSCDec(dsRow("sc_speins")) + dInteressi)
-                    dTotaleRate = dTotaleRate + NTSCDec(dsRow("sc_importoda"))
+                    dTotale = dTotale + (NTSCDec(dtrRow("sc_importoda")) + NTSCDec(dtrRow("sc_speins")) + dInteressi)
+                    dTotaleRate = dTotaleRate + NTSCDec(dtrRow("sc_importoda"))
                 End If
 
                 ' dTotaleInt sums the interest of every row of the document, while dTotaleIns is
                 ' overwritten and holds only the current row's amount plus fees.
                 dTotaleInt = dTotaleInt + dInteressi
                 If bIsInteressi Then
-                    dTotaleIns = NTSCDec(dsRow("sc_importoda")) * -1 + NTSCDec(dsRow("sc_speins")) * -1
+                    dTotaleIns = NTSCDec(dtrRow("sc_importoda")) * -1 + NTSCDec(dtrRow("sc_speins")) * -1
                 Else
-                    dTotaleIns = NTSCDec(dsRow("sc_importoda")) + NTSCDec(dsRow("sc_speins"))
+                    dTotaleIns = NTSCDec(dtrRow("sc_importoda")) + NTSCDec(dtrRow("sc_speins"))
                 End If
 
                 ' Currency totals move only for rows with a currency code. Otherwise they keep the
@@ -100,9 +100,9 @@ Partial Public Class CLE__STWO
                             If bIsInteressi Then
                                 ' The currency interest uses the same formula as the domestic
                                 ' interest on sc_impvalda but is left unrounded.
-                                dInteressiVal = (NTSCDec(dsRow("sc_impvalda")) * -1 * (DateDiff("d", NTSCDate(dsRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500
+                                dInteressiVal = (NTSCDec(dtrRow("sc_impvalda")) * -1 * (DateDiff("d", NTSCDate(dtrRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500
                             Else
-                                dInteressiVal = (NTSCDec(dsRow("sc_impvalda")) * (DateDiff("d", NTSCDate(dsRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500
+                                dInteressiVal = (NTSCDec(dtrRow("sc_impvalda")) * (DateDiff("d", NTSCDate(dtrRow("sc_datsca")), dtStswDataCalc))) * dStswPercInt / 36500
                             End If
                         End If
                     End If
@@ -110,15 +110,15 @@ Partial Public Class CLE__STWO
                     If bIsInteressi Then
                         ' The collection fees are converted with the row's currency, registration
                         ' date and exchange rate before being added to the currency total.
-                        dSpeinsoVal = oCldComm.ConvImpEur(False, NTSCDec(dsRow("sc_speins")) * -1, NTSCInt(dsRow("sc_codvalu")), NTSCDate(dsRow("sc_datreg")), NTSCDec(dsRow("sc_cambio")), False)
-                        dTotaleInsVal = NTSCDec(dsRow("sc_impvalda")) * -1 + dSpeinsoVal
-                        dTotaleVal = dTotaleVal + (NTSCDec(dsRow("sc_impvalda")) * -1 + dSpeinsoVal + dInteressiVal)
-                        dTotaleRateVal = dTotaleRateVal + NTSCDec(dsRow("sc_impvalda")) * -1
+                        dSpeinsoVal = oCldComm.ConvImpEur(False, NTSCDec(dtrRow("sc_speins")) * -1, NTSCInt(dtrRow("sc_codvalu")), NTSCDate(dtrRow("sc_datreg")), NTSCDec(dtrRow("sc_cambio")), False)
+                        dTotaleInsVal = NTSCDec(dtrRow("sc_impvalda")) * -1 + dSpeinsoVal
+                        dTotaleVal = dTotaleVal + (NTSCDec(dtrRow("sc_impvalda")) * -1 + dSpeinsoVal + dInteressiVal)
+                        dTotaleRateVal = dTotaleRateVal + NTSCDec(dtrRow("sc_impvalda")) * -1
                     Else
-                        dSpeinsoVal = oCldComm.ConvImpEur(False, NTSCDec(dsRow("sc_speins")), NTSCInt(dsRow("sc_codvalu")), NTSCDate(dsRow("sc_datreg")), NTSCDec(dsRow("sc_cambio")), False)
-                        dTotaleInsVal = NTSCDec(dsRow("sc_impvalda")) + dSpeinsoVal
-                        dTotaleVal = dTotaleVal + (NTSCDec(dsRow("sc_impvalda")) + dSpeinsoVal + dInteressiVal)
-                        dTotaleRateVal = dTotaleRateVal + NTSCDec(dsRow("sc_impvalda"))
+                        dSpeinsoVal = oCldComm.ConvImpEur(False, NTSCDec(dtrRow("sc_speins")), NTSCInt(dtrRow("sc_codvalu")), NTSCDate(dtrRow("sc_datreg")), NTSCDec(dtrRow("sc_cambio")), False)
+                        dTotaleInsVal = NTSCDec(dtrRow("sc_impvalda")) + dSpeinsoVal
+                        dTotaleVal = dTotaleVal + (NTSCDec(dtrRow("sc_impvalda")) + dSpeinsoVal + dInteressiVal)
+                        dTotaleRateVal = dTotaleRateVal + NTSCDec(dtrRow("sc_impvalda"))
                     End If
                 End If
             End If
@@ -207,10 +207,10 @@ Partial Public Class CLE__STWO
                 strTipocl = strTipoAtt
                 Dim cStawsta As String = "D"
                 If Not lCodStawck = 0 Then
-                    oCldStwo.GetCract(strDittaCorrente, lCodStawck, dsCact)
-                    If dsCact.Tables("CRACT").Rows.Count > 0 Then
-                        strTipocl = NTSCStr(dsCact.Tables("CRACT").Rows(0)("tb_tipolc"))
-                        cStawsta = NTSCStr(dsCact.Tables("CRACT").Rows(0)("CA_STATUS"))
+                    oCldStwo.GetCract(strDittaCorrente, lCodStawck, dsCract)
+                    If dsCract.Tables("CRACT").Rows.Count > 0 Then
+                        strTipocl = NTSCStr(dsCract.Tables("CRACT").Rows(0)("tb_tipolc"))
+                        cStawsta = NTSCStr(dsCract.Tables("CRACT").Rows(0)("CA_STATUS"))
                     Else
                         strTipocl = strTipoAtt
                         cStawsta = "D"
@@ -250,7 +250,7 @@ Partial Public Class CLE__STWO
                 dttTable.Rows(nRow)("xx_lcodlead") = lCodLead
                 dttTable.Rows(nRow)("xx_lcodtaco") = lCodTaco
             End If
-            dsRow = Nothing
+            dtrRow = Nothing
         Catch ex As Exception
             ' Any error is rethrown wrapped in an NTSException, so the caller's row loop stops.
             Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))

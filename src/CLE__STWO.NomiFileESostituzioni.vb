@@ -5,7 +5,7 @@ Partial Public Class CLE__STWO
 	Inherits CLE__WORD
 
 	Public Overrides Function SetNomeFileDoc(ByVal strFileDocDefault As String, ByRef dttTable As DataTable, ByVal nRow As Integer, ByVal bUnicofile As Boolean, ByVal strModello As String, ByRef strParams() As String) As String
-		Dim i, c, nContoCli, nLead, codnumord As Integer
+		Dim i, nPosPunto, nContoCli, nLead, codnumord As Integer
 		Dim codserie As String
 		Dim strReturn As String
 		Dim strDrive, strExt, strCampi() As String
@@ -111,13 +111,13 @@ Partial Public Class CLE__STWO
 							' blank series, e.g. 42, "A", ".doc" gives "000000042A.doc".
 							strReturn = strDrive & "\" & Format(codnumord, "000000000") & NTSCStr(IIf(codserie = " ", "", codserie)) & strExt
 						Else
-							c = strNomeFile.LastIndexOf("."c)
-							If c > 0 Then
+							nPosPunto = strNomeFile.LastIndexOf("."c)
+							If nPosPunto > 0 Then
 								' Keeps the base name and adds date, company, order number and
 								' series (omitted when bckCliForn), then the account padded to 7
 								' digits, e.g. 42, "A", 1234 gives
 								' "Base<yyyyMMdd><company>42A0001234.doc".
-								strNomeFile = Left(strNomeFile, c) & Year(Now) & Right("00" & Month(Now), 2) & Right("00" & Day(Now), 2) & oApp.Ditta & NTSCStr(IIf(bckCliForn = False, codnumord & codserie, "")) & Format(nContoCli, "0000000") & Right(strNomeFile, Len(strNomeFile) - c)
+								strNomeFile = Left(strNomeFile, nPosPunto) & Year(Now) & Right("00" & Month(Now), 2) & Right("00" & Day(Now), 2) & oApp.Ditta & NTSCStr(IIf(bckCliForn = False, codnumord & codserie, "")) & Format(nContoCli, "0000000") & Right(strNomeFile, Len(strNomeFile) - nPosPunto)
 
 							Else
 								' Without an extension the whole name is replaced by the generated

@@ -15,7 +15,7 @@ Partial Public Class CLE__STWO
         Dim strWhere As String = ""
         Dim strOrderBy As String = ""
 
-		Dim dttWord As New DataTable
+		Dim dttDati As New DataTable
 		Dim dttModel As New DataTable
 
 		Try
@@ -86,11 +86,11 @@ Partial Public Class CLE__STWO
                                     "tsk_posiz2, tsk_uid2," &
                                     "tsk_posiz3, tsk_uid3"
 
-			If oCldStwo.GetDataBnpmgcom(strWhere, strOrderBy, bGestTabcont, nAnno, strSerie, lNumero, dtDataComp, dttWord) = False Then
+			If oCldStwo.GetDataBnpmgcom(strWhere, strOrderBy, bGestTabcont, nAnno, strSerie, lNumero, dtDataComp, dttDati) = False Then
 				Return False
 			End If
 
-			If dttWord.Rows.Count = 0 Then
+			If dttDati.Rows.Count = 0 Then
 				ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 129491681434656024, "Nessuna riga da stampare per il preventivo selezionato.")))
 				Return False
 			End If
@@ -98,10 +98,10 @@ Partial Public Class CLE__STWO
             ' With the default "-1", a .DOTX template goes to OpenOffice unless DOTX_No_Word is
             ' set to 0. strDot must have at least 5 characters, or Substring throws.
             If strDot.Substring(strDot.Length - 4).ToUpper = ".OTT" Or (strDot.Substring(strDot.Length - 5).ToUpper = ".DOTX" And CLN__STD.NTSCInt(oCldStwo.GetSettingBus("OPZIONI", ".", ".", "DOTX_No_Word", "-1", " ", "-1")) <> 0) Then
-                StampaOpenoffice(dttWord, strDot, strDoc, "co_comme", True, True, bConsentiModifiche, "co_comme", dttModel)
+                StampaOpenoffice(dttDati, strDot, strDoc, "co_comme", True, True, bConsentiModifiche, "co_comme", dttModel)
             Else
                 If ApreWord() = True Then
-                    StampaWord(dttWord, strDot, strDoc, "co_comme", True, True, bConsentiModifiche, "co_comme", dttModel)
+                    StampaWord(dttDati, strDot, strDoc, "co_comme", True, True, bConsentiModifiche, "co_comme", dttModel)
 
                     ' When edits are allowed, Word stays open, and the message holds printing
                     ' until the user closes it.
