@@ -289,7 +289,7 @@ Partial Public Class CLE__STWO
                             strValore = "No"
                     End Select
                 Case "ar_umdapr"
-                    Dim c As String = NTSCStr((dtr("ar_umdapr")))
+                    Dim c As String = NTSCStr(dtr("ar_umdapr"))
                     Select Case c
                         Case "P"
                             strValore = "Principale"
@@ -305,7 +305,7 @@ Partial Public Class CLE__STWO
                 Case "ar_magvend"
                     strValore = NTSCStr(dtr("ar_magvend"))
                 Case "ar_umintra2"
-                    Dim c As String = NTSCStr((dtr("ar_umintra2")))
+                    Dim c As String = NTSCStr(dtr("ar_umintra2"))
                     Select Case c
                         Case "N"
                             strValore = "Nessuna"

@@ -20,7 +20,6 @@ Partial Public Class CLE__STWO
                                                     ByVal bStawckRuolodest As Boolean, ByVal bStawckDestconruolo As Boolean, ByVal strStawOp_Oggetto As String, ByVal strStawOp_Codart As String, ByVal strStawOp_Opinc As String, _
                                                     ByVal nStawOp_Codperv As Integer, ByVal nStawOp_Codtopp As Integer, ByVal nStawOp_Codcamp As Integer, ByVal strStawCa_Oggetto As String, ByVal nStawCa_Codtaco As Integer, _
                                                     ByVal strStawCa_Dataperv As String, ByVal dStawCa_Oraprev As Decimal, ByVal strStawCa_Opincpr As String, ByVal lModuliDittaDitt As Integer, ByVal lModuliExtDittaDitt As Integer, ByVal dttScad As DataTable) As Boolean
-        Dim dttDatidoc As New DataTable
         Dim i As Integer
         Dim lCodlstn As Integer
 

@@ -79,10 +79,6 @@ Partial Public Class CLE__STWO
             ' "mo_codart.ar_gif1" becomes "ar_gif1".
             If strCampoTmp = "mo_codart.ar_gif1" Then strCampoTmp = "ar_gif1"
             If strCampoTmp = "mo_codart.ar_gif2" Then strCampoTmp = "ar_gif2"
-            If strCampoTmp = "mo_pathfile" Then strCampoTmp = "mo_pathfile"
-            If strCampoTmp = "td_pathfile1" Then strCampoTmp = "td_pathfile1"
-            If strCampoTmp = "td_pathfile2" Then strCampoTmp = "td_pathfile2"
-            If strCampoTmp = "td_pathfilefin" Then strCampoTmp = "td_pathfilefin"
 
 
             If strCampoTmp = "det_codart.ar_gif1" Then strCampoTmp = "ar_gif1"
@@ -267,17 +263,9 @@ Partial Public Class CLE__STWO
                                                    ByVal bStatoprev2 As Boolean, ByVal bStatoprev3 As Boolean, ByVal bStatoprev4 As Boolean, ByVal bStatoprev5 As Boolean, ByVal nAnno As Integer,
                                                    ByVal lNumero As Integer, ByVal strSerie As String, ByVal strdtDataComp As String) As Boolean
 
-        'Variabili propedeutiche allo svuotamento della tabella tb_temp delle variabili...
-        'per l'Open Office
         Dim dtbBnpmprog As New DataTable
-        Dim lNumeroTitoliTabella As Integer = 0
-        Dim lIdxTitoloTabella As Integer = 0
         Dim dtbVariabiliPresente As New DataTable
-        Dim dtbVariabiliParent As New DataTable
-        Dim arrDyn As Object = Nothing
-        Dim strNomeFile As String = ""
         Dim strExt As String = "" 'Open Office/Word
-        'Variabili propedeutiche allo svuotamento della tabella tb_temp delle variabili
 
         Try
             ' TEST VALIDITA' SETTAGGIO P.SHEETS PER IL MODELLO DA STAMPARE E FOLDER OUTPUT DOC GENERATI

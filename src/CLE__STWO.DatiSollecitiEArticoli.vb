@@ -145,8 +145,6 @@ Partial Public Class CLE__STWO
                                                    ByVal bModaleOutlook As Boolean, ByVal bConvPdf As Boolean) As Boolean
         Dim dttVariabili As New DataTable
 
-        Dim nRvn As Integer = 0
-        Dim lRow As Integer = 0
 
         Dim dttCurDoc As New DataTable
         Dim dttRitorno As New DataTable

@@ -21,7 +21,7 @@ Partial Public Class CLE__STWO
 
             ' Word versions below 12 cannot handle the Open XML formats, so a .dotx template or a
             ' .docx output is refused there.
-            If dWordVersion < CDec(12) Then
+            If dWordVersion < 12 Then
                 If strModello.Length >= 5 Then
                     If strModello.Substring(strModello.Length - 5).ToLower = ".dotx" Then
                         ThrowRemoteEvent(New NTSEventArgs("", oApp.Tr(Me, 129011098596597960, _
@@ -63,7 +63,7 @@ Partial Public Class CLE__STWO
         Catch Err As Exception
             ' When the error handler does not rethrow, the error is only raised as an event and
             ' the function ends with its default value, False.
-            If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me, , oApp.InfoError)) : Exit Function
+            If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me, , oApp.InfoError))
             ThrowRemoteEvent(New NTSEventArgs("", GestError(Err, Me, , oApp.InfoError)))
         End Try
 
@@ -272,7 +272,7 @@ Partial Public Class CLE__STWO
             Return True
 
         Catch Err As Exception
-            If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me, , oApp.InfoError)) : Exit Function
+            If GestErrorCallThrow() Then Throw New NTSException(GestError(Err, Me, , oApp.InfoError))
             ThrowRemoteEvent(New NTSEventArgs("", GestError(Err, Me, , oApp.InfoError)))
         Finally
             If bUsaPec Then oApp.User.Nome = strUserSender

@@ -8,15 +8,13 @@ Partial Public Class CLE__STWO
                                                    ByVal strCampo As String, _
                                                    ByRef strValore As String) As Boolean
         Try
-            With dtr
-                Select Case strCampo
-                    ' strPar5 is passed through unformatted; if it was never set, strValore
-                    ' becomes Nothing.
-                    Case "xx_datastampa" : strValore = strPar5
-                    Case Else
-                        Return MyBase.SostituisciCampo(dtr, strCampo, strValore)
-                End Select
-            End With
+            Select Case strCampo
+                ' strPar5 is passed through unformatted; if it was never set, strValore
+                ' becomes Nothing.
+                Case "xx_datastampa" : strValore = strPar5
+                Case Else
+                    Return MyBase.SostituisciCampo(dtr, strCampo, strValore)
+            End Select
             Return True
         Catch Err As Exception
             If CLN__STD.GestErrorCallThrow() Then Throw New NTSException(CLN__STD.GestError(Err, Me, "", oApp.InfoError, "", False))

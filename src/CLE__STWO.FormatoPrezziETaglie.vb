@@ -29,7 +29,7 @@ Partial Public Class CLE__STWO
             End If
         Catch ex As Exception
             ' Errors are wrapped and rethrown, so the caller never gets a partial format string.
-            Throw New NTSException(GestError(ex, CType(Me, Object), "", oApp.InfoError, "", False))
+            Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))
         End Try
     End Function
 
@@ -226,7 +226,7 @@ Partial Public Class CLE__STWO
         Catch ex As Exception
             ' The error is logged and swallowed. Callers see no failure and may read dMisura
             ' values that were only partly computed.
-            GestError(ex, CType(Me, Object), "", oApp.InfoError, oApp.ErrorLogFile, True)
+            GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
         End Try
     End Sub
 #End Region

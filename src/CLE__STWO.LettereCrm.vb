@@ -219,8 +219,6 @@ Partial Public Class CLE__STWO
     Dim bAnnoSerie As Boolean
     Dim bSegType As Boolean
 
-    Dim lSeq As Integer = 0
-    Dim lRes As Integer = 0
 
     Dim dtbDatiDot As New DataTable
     Dim dtbDx As New DataTable

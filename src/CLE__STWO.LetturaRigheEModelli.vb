@@ -250,7 +250,6 @@ Partial Public Class CLE__STWO
                 dttTable.Rows(nRow)("xx_lcodlead") = lCodLead
                 dttTable.Rows(nRow)("xx_lcodtaco") = lCodTaco
             End If
-            dtrRow = Nothing
         Catch ex As Exception
             ' Any error is rethrown wrapped in an NTSException, so the caller's row loop stops.
             Throw New NTSException(GestError(ex, Me, "", oApp.InfoError, "", False))

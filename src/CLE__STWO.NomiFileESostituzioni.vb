@@ -136,7 +136,7 @@ Partial Public Class CLE__STWO
 					Else
 						CType(oCleComm, CLELBMENU).ScriviAllole(strDittaCorrente, NTSCStr(IIf(strPrgParent = "BNORGSOR", "BSORGSOR", "BSORCONF")), "O", "F", NTSCStr(dttTable.Rows(nRow).Item("td_tipork")), NTSCInt(dttTable.Rows(nRow).Item("td_anno")), NTSCStr(dttTable.Rows(nRow).Item("td_serie")), NTSCInt(dttTable.Rows(nRow).Item("td_numord")), 0, NTSCInt(dttTable.Rows(nRow).Item("td_conto")), 0, "", 0, 0, "", "", True, strReturn, 0, 0, 0, 0)
 					End If
-				Case "R", "Q", "#", "$", "H", "O", "Q", "V", "X", "Y"
+				Case "R", "Q", "#", "$", "H", "V", "X", "Y"
 					CType(oCleComm, CLELBMENU).ScriviAllole(strDittaCorrente, "BSORGSOR", "O", "F", NTSCStr(dttTable.Rows(nRow).Item("td_tipork")), NTSCInt(dttTable.Rows(nRow).Item("td_anno")), NTSCStr(dttTable.Rows(nRow).Item("td_serie")), NTSCInt(dttTable.Rows(nRow).Item("td_numord")), 0, NTSCInt(dttTable.Rows(nRow).Item("td_conto")), 0, "", 0, 0, "", "", True, strReturn, 0, 0, 0, 0)
 				Case "G"
 					' The output path is stored through strQueryWordTestoffPath before the

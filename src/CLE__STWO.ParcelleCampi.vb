@@ -195,11 +195,11 @@ Partial Public Class CLE__STWO
                 Case "xx_totimponib"
                     ' All eight taxable slots are added whether or not a VAT code is set in them,
                     ' e.g. 100.00 + 50.00 + six zeros = 150.00.
-                    strValore = NTSCDec(NTSCDec(dr("tm_imponib_1")) + NTSCDec(dr("tm_imponib_2")) + NTSCDec(dr("tm_imponib_3")) + NTSCDec(dr("tm_imponib_4")) + NTSCDec(dr("tm_imponib_5")) + NTSCDec(dr("tm_imponib_6")) + NTSCDec(dr("tm_imponib_7")) + NTSCDec(dr("tm_imponib_8"))).ToString(oApp.FormatImporti)
+                    strValore = (NTSCDec(dr("tm_imponib_1")) + NTSCDec(dr("tm_imponib_2")) + NTSCDec(dr("tm_imponib_3")) + NTSCDec(dr("tm_imponib_4")) + NTSCDec(dr("tm_imponib_5")) + NTSCDec(dr("tm_imponib_6")) + NTSCDec(dr("tm_imponib_7")) + NTSCDec(dr("tm_imponib_8"))).ToString(oApp.FormatImporti)
                 Case "xx_totimposta"
                     ' The total tax is built the same way from the eight tax slots. It uses the
                     ' stored amounts, not the text shown by xx_imposta_n for zero-rate slots.
-                    strValore = NTSCDec(NTSCDec(dr("tm_imposta_1")) + NTSCDec(dr("tm_imposta_2")) + NTSCDec(dr("tm_imposta_3")) + NTSCDec(dr("tm_imposta_4")) + NTSCDec(dr("tm_imposta_5")) + NTSCDec(dr("tm_imposta_6")) + NTSCDec(dr("tm_imposta_7")) + NTSCDec(dr("tm_imposta_8"))).ToString(oApp.FormatImporti)
+                    strValore = (NTSCDec(dr("tm_imposta_1")) + NTSCDec(dr("tm_imposta_2")) + NTSCDec(dr("tm_imposta_3")) + NTSCDec(dr("tm_imposta_4")) + NTSCDec(dr("tm_imposta_5")) + NTSCDec(dr("tm_imposta_6")) + NTSCDec(dr("tm_imposta_7")) + NTSCDec(dr("tm_imposta_8"))).ToString(oApp.FormatImporti)
                 Case "tm_imponib_1"
                     strValore = NTSCDec(dr("tm_imponib_1")).ToString(oApp.FormatImporti)
                 Case "tm_imponib_2"
@@ -312,7 +312,7 @@ Partial Public Class CLE__STWO
                 Case "xx_totdoc"
                     ' The net amount to pay is the document total minus withholding tax and other
                     ' contributions, e.g. 1000.00 - 200.00 - 40.00 = 760.00.
-                    strValore = NTSCDec(NTSCDec(dr("tm_totdoc")) - NTSCDec(dr("tm_ritenut")) - NTSCDec(dr("tm_altriprev"))).ToString(oApp.FormatImporti)
+                    strValore = (NTSCDec(dr("tm_totdoc")) - NTSCDec(dr("tm_ritenut")) - NTSCDec(dr("tm_altriprev"))).ToString(oApp.FormatImporti)
                     '-----------------------------------------------------
                 Case "tm_datsca_1"
                     strValore = NTSCDate(dr("tm_datsca_1")).ToShortDateString

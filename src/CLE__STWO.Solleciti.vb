@@ -57,8 +57,6 @@ Partial Public Class CLE__STWO
 		Dim dttDatiElab As New DataTable
 		Dim dttDatiElab2 As New DataTable
 		Dim dttTemp As New DataTable
-		Dim n As Integer = 0
-		Dim i As Integer = 0
 		Dim oSendTmp As Object = Nothing
 		Dim strErr As String = ""
 		Dim strExt As String = ""
@@ -231,19 +229,19 @@ Partial Public Class CLE__STWO
 				If (strSendTipo = " " Or strSendTipo = "S") And bConvPdf Then
 					For Each oRow As DataRow In dttDatiElab2.Rows
 						If strSendTipo = " " AndAlso oCldStwo.GetTipoSend(strDittaCorrente, NTSCInt(oRow!conto)) <> "S" Then Continue For
-						strFileSpe = NTSCStr(CType(oRow, DataRow)!file).Trim
+						strFileSpe = NTSCStr(oRow!file).Trim
 						' The check uses the last 4 characters, so ".docx" is caught as "DOCX".
 						' For example, "a.docx" becomes "a.PDF".
 						strExtFile = strFileSpe.Substring(strFileSpe.Length - 4).ToUpper
 						If strExtFile = ".DOC" Then
 							strFileSpe = strFileSpe.Substring(0, strFileSpe.Length - 4) & ".PDF"
-							Me.DocToPdf(NTSCStr(CType(oRow, DataRow)!file), strFileSpe)
+							Me.DocToPdf(NTSCStr(oRow!file), strFileSpe)
 						ElseIf strExtFile = "DOCX" Then
 							strFileSpe = strFileSpe.Substring(0, strFileSpe.Length - 5) & ".PDF"
-							Me.DocToPdf(NTSCStr(CType(oRow, DataRow)!file), strFileSpe)
+							Me.DocToPdf(NTSCStr(oRow!file), strFileSpe)
 						ElseIf strExtFile = ".ODT" Then
 							strFileSpe = strFileSpe.Substring(0, strFileSpe.Length - 4) & ".PDF"
-							Me.OdtToPdf(NTSCStr(CType(oRow, DataRow)!file), strFileSpe)
+							Me.OdtToPdf(NTSCStr(oRow!file), strFileSpe)
 						End If
 						' Other extensions are written back unchanged apart from trimming.
 						oRow!file = strFileSpe

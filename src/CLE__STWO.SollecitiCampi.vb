@@ -22,8 +22,6 @@ Partial Public Class CLE__STWO
         ' a String, lands in the Catch. There the field is reported as unknown in the text and
         ' False is returned.
         Try
-            strCin = ""
-            strAbi = ""
             'Prendo il codice abi cab da sc_numcc e separo il cin e compongo l'abi
             If Trim(NTSCStr(dtr("sc_numcc"))) <> "" Then
                 If InStr(1, NTSCStr(dtr("sc_numcc")), "#") > 0 Then

@@ -23,7 +23,6 @@ Partial Public Class CLE__STWO
       Dim dsTaglieRagg As DataSet = Nothing
       Dim dsArticoVar As DataSet = Nothing
       Dim nIntMovimFor As Integer
-      Dim i As Integer
 
       ' The first character of ar_codappr gives the number of sizes. With Option Strict Off a
       ' non-numeric character throws here, and the outer Catch logs it. Counts other than 2 to 5
@@ -300,7 +299,7 @@ Partial Public Class CLE__STWO
 
       ' The error is logged and not rethrown, so the caller cannot tell from the call that the
       ' fields were only partly updated.
-      Dim strErr As String = GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
+      GestError(ex, Me, "", oApp.InfoError, oApp.ErrorLogFile, True)
 
     End Try
 
