@@ -6,6 +6,8 @@ Public Class Ambiente
     Implements IDisposable
 
     Public Const DITTA As String = "PROVA"
+    ' Un'immagine PNG di 2x1 pixel (larga il doppio che alta)
+    Public Const PNG As String = "iVBORw0KGgoAAAANSUhEUgAAAAIAAAABCAIAAAB7QOjdAAAADUlEQVR4nGP4z8AARAAI/gH/xp559wAAAABJRU5ErkJggg=="
     Public strDir As String                         ' Cartella della prova, scritta come percorso UNC
     Public oApp As New CLE__APP
     Public oStwo As New CLE__STWO

@@ -7,7 +7,7 @@ Public Class ArticoliTest
     Private Function Prepara(ByVal strPrgParent As String, ByRef strFoto As String) As Ambiente
         Dim amb As New Ambiente(strPrgParent)
         strFoto = amb.strDir & "foto.png"
-        File.WriteAllBytes(strFoto, Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAIAAAABCAIAAAB7QOjdAAAADUlEQVR4nGP4z8AARAAI/gH/xp559wAAAABJRU5ErkJggg=="))
+        File.WriteAllBytes(strFoto, Convert.FromBase64String(Ambiente.PNG))
         amb.Sql("INSERT INTO artico (codditt, ar_codart, ar_descr, ar_gruppo, ar_sotgru, ar_conver, ar_gif1) VALUES ('PROVA', 'A1', 'Vite', 1, 10, 1, NULL)," &
                 " ('PROVA', 'A2', 'Bullone', 2, 20, 1.5, NULL), ('PROVA', 'A3', 'Dado', 1, 10, 2, @p0)", strFoto)
         Return amb

@@ -141,7 +141,7 @@ Public Class AvvioTest
             amb.Sql("DROP TABLE leads")
             Assert.False(oStwo.LeggiDatiDitta("ALTRA"))
             UltimoErrore(amb, 3, "tabanaz")
-            Assert.Equal("PROVA", oStwo.strDittaCorrente)
+            Assert.Equal(Ambiente.DITTA, oStwo.strDittaCorrente)
             Assert.Equal(0, oStwo.CercaContoDaLead(10))
             UltimoErrore(amb, 4, "")
         End Using

@@ -3,9 +3,6 @@
 ' poggiano: i controlli prima della stampa, i formati della mappa dei campi, i nomi dei documenti.
 Public Class OrdiniTest
 
-    ' Un'immagine PNG di 2x1 pixel (larga il doppio che alta)
-    Private Const PNG As String = "iVBORw0KGgoAAAANSUhEUgAAAAIAAAABCAIAAAB7QOjdAAAADUlEQVR4nGP4z8AARAAI/gH/xp559wAAAABJRU5ErkJggg=="
-
     ' La select degli ordini del chiamante: testata, righe, cliente, articolo e assortimento di taglie
     Private Const ORDINI As String = "SELECT testord.*, mo_riga, mo_codart, mo_quant, mo_prezzo, mo_scont1, mo_valore, an_descr1, ar_descr, ar_gif1, ar_codappr, tb_desappr" &
         " FROM testord JOIN movord ON mo_numord = td_numord JOIN anagra ON an_conto = td_conto" &
@@ -22,7 +19,7 @@ Public Class OrdiniTest
         amb.oStwo.strQuery = strQuery
         amb.oStwo.strTipoInviaA = "E"
         amb.oStwo.strInviaA = "ufficio@prova.it"
-        File.WriteAllBytes(amb.strDir & "foto.png", Convert.FromBase64String(PNG))
+        File.WriteAllBytes(amb.strDir & "foto.png", Convert.FromBase64String(Ambiente.PNG))
         amb.Sql("INSERT INTO anagra (codditt, an_conto, an_descr1) VALUES ('PROVA', 1001, 'Rossi spa'), ('PROVA', 1002, 'Bianchi srl')")
         amb.Sql("INSERT INTO leads (codditt, le_codlead, le_descr1) VALUES ('PROVA', 501, 'Verdi snc')")
         amb.Sql("INSERT INTO artico (codditt, ar_codart, ar_descr, ar_codappr, ar_gesvar, ar_forn, ar_gif1) VALUES ('PROVA', 'MAGLIA', 'Maglia cotone', '3T', 'N', 1002, @p0)", amb.strDir & "foto.png")
@@ -55,7 +52,7 @@ Public Class OrdiniTest
     End Function
 
     Private Function Oggi() As String
-        Return Now.ToString("yyyyMMdd") & "PROVA"
+        Return Now.ToString("yyyyMMdd") & Ambiente.DITTA
     End Function
 
 #Region "Un programma per test"
